@@ -1,0 +1,7 @@
+Namespace Controller
+''' <summary>
+''' Declares no members, so instances carry no state or behaviour.
+''' </summary>
+Public Class NetworkConfig
+End Class
+End Namespace
