@@ -10,7 +10,7 @@ Imports EvriVia.Logging
 ''' it through one of the StartManagerThread overloads.
 ''' </summary>
 Public MustInherit Class ManagedThread
-  Public Delegate Sub UnhandledExceptionDelegate(Ex As Exception)
+  Public Delegate Function UnhandledExceptionDelegate(Ex As Exception) As Boolean
 
   Private Shared mUnhandledException As UnhandledExceptionDelegate = Nothing
 
@@ -39,9 +39,8 @@ Public MustInherit Class ManagedThread
     Catch ta As ThreadAbortException ' Ende!
       Log.WriteInfo(Me, mManager.Name & ": Ende")
     Catch Ex As Exception
-      If mUnhandledException IsNot Nothing Then
-        mUnhandledException.Invoke(Ex)
-      End If
+      ' True from the handler means handled: the thread ends and the program goes on.
+      If mUnhandledException IsNot Nothing AndAlso mUnhandledException.Invoke(Ex) Then Return
       Throw Ex
     End Try
   End Sub

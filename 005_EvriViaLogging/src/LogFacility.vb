@@ -38,7 +38,7 @@ Public Class LogFacility
         Dim Typename As String = Type.FullName
         ' Types outside this namespace keep their full name.
         If Typename.StartsWith("EvriVia.") Then
-            Return Typename.Remove(0, 9)
+            Return Typename.Remove(0, 8)
         Else
             Return Typename
         End If

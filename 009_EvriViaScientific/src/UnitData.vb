@@ -52,7 +52,7 @@ Public Class Unit
         Throw New ArgumentOutOfRangeException("Number", "Unit number be within range for dimension")
       End If
       'Get unit data:
-      Dim Unit1 As UnitData = Dim1.Item(Num)
+      Dim Unit1 As UnitData = Dim1.UnitData(Num)
       'Setup unit:
       mNumber = Num
       mName = Unit1.Name
