@@ -422,7 +422,8 @@ Namespace AK
         ''' remote mode is left, which raises ModeChangeCompleteEvent if it was active.
         ''' </summary>
         Private Sub HandleStateChangeNotification(ByVal M As StateChangeNotification)
-            If M.NewState <> Client.States.Connected Then
+            ' A lost client may report more than one such change; only the first finds a connection.
+            If M.NewState <> Client.States.Connected AndAlso mConnection IsNot Nothing Then
                 Log.WriteNotice(Me, "Verbindung besteht nicht mehr")
                 mConnection.Dispose()
                 mConnection = Nothing

@@ -54,6 +54,7 @@ Namespace ManagedTcp
                     If mState <> States.Connected Then mSending = False
                     ' Called after mState is updated, so an override already sees the new state.
                     OnStateChanged(oldState, value)
+                    RaiseEvent StateChanged(Me, oldState, value)
                 End If
             End Set
         End Property
@@ -441,6 +442,7 @@ Namespace ManagedTcp
             ' The state is set first, so mSending is already cleared and OnError sees Error.
             State = States.Error
             OnError(E)
+            RaiseEvent ConnectionError(Me, E)
         End Sub
 
         ''' <summary>

@@ -12,8 +12,8 @@ Public Class HostMsgFilter
 
 
     ''' <summary>
-    ''' Both values use the byte order BitConverter produces from the address bytes, which is the
-    ''' machine's order. The IPAddress constructor converts the same way.
+    ''' Both values hold the address with its first byte highest, so 192.168.1.0 is &amp;HC0A80100
+    ''' and the mask 255.255.255.0 is &amp;HFFFFFF00.
     ''' </summary>
     Private mAddress As UInteger
     Private mNetmask As UInteger
@@ -63,6 +63,12 @@ Public Class HostMsgFilter
 
 #Region "Funktionen"
 
+    Private Shared Function ToUInt32(ByVal A As IPAddress) As UInteger
+        Dim B As Byte() = A.GetAddressBytes()
+        Return (CUInt(B(0)) << 24) Or (CUInt(B(1)) << 16) Or (CUInt(B(2)) << 8) Or B(3)
+    End Function
+
+
     ''' <summary>
     ''' Dient zum Prüfen, ob die Nachricht zum Client weitergeleitet werden soll
     ''' </summary>
@@ -75,7 +81,7 @@ Public Class HostMsgFilter
         ' Only IPv4 senders fit the 32-bit comparison. Source must not be Nothing.
         Trace.Assert(M.Source.AddressFamily = Sockets.AddressFamily.InterNetwork)
 
-        Dim Value As UInteger = BitConverter.ToUInt32(M.Source.Address.GetAddressBytes(), 0)
+        Dim Value As UInteger = ToUInt32(M.Source.Address)
 
         ' Passes when all bits selected by the mask agree. The default mask of all ones requires
         ' the exact address.
@@ -110,7 +116,7 @@ Public Class HostMsgFilter
 
         Trace.Assert(Address.AddressFamily = Sockets.AddressFamily.InterNetwork)
 
-        Me.Address = BitConverter.ToUInt32(Address.GetAddressBytes(), 0)
+        Me.Address = ToUInt32(Address)
         Me.Netmask = Netmask
 
     End Sub
