@@ -516,7 +516,7 @@ Public NotInheritable Class Application
             If (MandatoryConnections And S320Connections.Link) <> S320Connections.None Then Device.OpenLinkConnection(mLinkPort)
             If (MandatoryConnections And S320Connections.Comm) <> S320Connections.None Then Program.OpenCommConnection(mCommPort)
             If (MandatoryConnections And S320Connections.NetIO) <> S320Connections.None Then Program.OpenNetIOConnection(mNetIOPort)
-            If (MandatoryConnections And S320Connections.PubSub) <> S320Connections.None Then Program.StartSubscriptions()
+            If (MandatoryConnections And S320Connections.PubSub) <> S320Connections.None Then Program.StartSubscriptions() : PubSubConnected = True
         End Sub
 
         ''' <summary>Trennen</summary>
@@ -526,6 +526,7 @@ Public NotInheritable Class Application
             Program.CloseCommConnection()
             Program.CloseNetIOConnection()
             Program.StopSubscriptions()
+            PubSubConnected = False
         End Sub
 
         ''' <summary> Erreichbarkeits-Test</summary>
@@ -603,6 +604,8 @@ Public NotInheritable Class Application
             AddHandler Device.LinkStateChanged, AddressOf LinkStateChangedHandler
             AddHandler Program.CommStateChanged, AddressOf CommStateChangedHandler
             AddHandler Program.NetIOStateChanged, AddressOf NetIOStateChangedHandler
+            AddHandler Program.ReadParamsComplete, Sub(P, Err) ReadParamsComplete(Not String.IsNullOrEmpty(Err))
+            AddHandler Program.WriteModifiedComplete, Sub(P, Err) WriteModifiedParamsComplete(Not String.IsNullOrEmpty(Err))
 
             'Status
             LinkConnected = Device.LinkConnectionState = EvriVia.Network.ManagedTcp.Client.States.Connected
@@ -869,6 +872,8 @@ Public NotInheritable Class Application
         None = &H0 ''< Keine zusätzliche Optionen
         UseTopLevelDir = &H1 ''< Das Verzeichnis oberhalb des Programms ist Datenverzeichnis
         NoIniFile = &H2 ''< Keine Verwendung der INI Datei
+        AllowAllDataDirs = &H4 ''< Jedes Datenverzeichnis zulässig: ist es nicht anzulegen, startet das Programm trotzdem
+        ReadOnlyDataDir = &H8 ''< Das Datenverzeichnis wird nur gelesen, Startup legt es nicht an
     End Enum
     Private Shared mStartupOptions As StartupOptions
 
@@ -1170,6 +1175,8 @@ Public NotInheritable Class Application
                     Val = E.AsString
                 ElseIf T Is GetType(Net.IPAddress) Then
                     Val = Net.IPAddress.Parse(E.AsString)
+                ElseIf T.IsEnum Then
+                    Val = [Enum].Parse(T, E.AsString)
                 Else
                     Throw New IniFile.FormatException("Falscher Typ für Attribut " & E.Key)
                 End If
@@ -1494,9 +1501,10 @@ Public NotInheritable Class Application
                         mDataDir = My.Computer.FileSystem.GetParentPath(My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData)
                     End If
 
-                    If Not My.Computer.FileSystem.DirectoryExists(mDataDir) Then
+                    If (Options And StartupOptions.ReadOnlyDataDir) = StartupOptions.None AndAlso Not My.Computer.FileSystem.DirectoryExists(mDataDir) Then
                         Try
                             My.Computer.FileSystem.CreateDirectory(mDataDir)
+                        Catch Ex As System.Exception When (Options And StartupOptions.AllowAllDataDirs) <> StartupOptions.None
                         Catch Ex As System.Exception
                             CriticalMsgBox("Das Verzeichnis " & vbCrLf & vbCrLf & vbTab & mDataDir & vbCrLf & vbCrLf & "kann nicht angelegt werden. Die Fehlermeldung ist:" & vbCrLf & vbCrLf & Ex.Message)
                             Return True
