@@ -1,11 +1,10 @@
 Imports System.Net
-Imports EvriVia.Base
+Imports EvriVia.Core
 Imports EvriVia.Network
 
 Imports EvriVia.PrisaTec
-Imports EvriVia.s320.Forms
-Imports EvriVia.rd320.Devices.Controllers
-Imports EvriVia.rd320.Devices.Controllers.Net
+Imports EvriVia.S320.Controller
+Imports EvriVia.S320.Controller.Link
 
 Public Class DiscoveredControllerComparer
     Implements IComparer

@@ -39,7 +39,7 @@ Public Class MainForm
 #Region "Event Handlers"
 
   Private Sub SmallSizeMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SmallSizeMenuItem.Click
-    DisplayStyle = S320DisplayStyle.Normal
+    DisplayStyle = S320DisplayStyle.Small
   End Sub
 
   Private Sub LargeSizeMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LargeSizeMenuItem.Click
@@ -68,7 +68,7 @@ Public Class MainForm
     Dim displayMargin As Padding
     Dim lShowButtons As Boolean = False
 
-    ' Buttons exist only in Large style. In Normal style the ShowButtons setting is kept, but
+    ' Buttons exist only in Large style. In Small style the ShowButtons setting is kept, but
     ' its menu item is disabled and shown unchecked.
     If DisplayStyle = S320DisplayStyle.Large Then
       If ShowButtons = True Then
@@ -87,7 +87,7 @@ Public Class MainForm
       ShowButtonsMenuItem.Checked = False
     End If
 
-    If DisplayStyle = S320DisplayStyle.Normal Then
+    If DisplayStyle = S320DisplayStyle.Small Then
       SmallSizeMenuItem.Checked = True
       LargeSizeMenuItem.Checked = False
     Else

@@ -32,8 +32,8 @@ Partial Friend Class MyApplication
 
     Private Sub HandleUnhandledException(ByVal Sender As Object, ByVal E As Microsoft.VisualBasic.ApplicationServices.UnhandledExceptionEventArgs) Handles Me.UnhandledException
         Me.HideSplashScreen()
-        ' The shared handler's result decides whether the application exits after this error.
-        E.ExitApplication = Global.EvriVia.Application.UnhandledException(E.Exception)
+        ' The shared handler's result True means handled, so the application goes on.
+        E.ExitApplication = Not Global.EvriVia.Application.UnhandledException(E.Exception)
     End Sub
 
     Private Sub HandleStartupNextInstance(ByVal Sender As Object, ByVal e As Microsoft.VisualBasic.ApplicationServices.StartupNextInstanceEventArgs) Handles Me.StartupNextInstance
