@@ -83,6 +83,13 @@ Public Class NetworkTests
     Assert.Throws(Of ArgumentException)(Sub() Subnet.Netmask = &HFF00FF00UI)
   End Sub
 
+  <Fact>
+  Public Sub HelpersNameMacAddressesAndSocketErrors()
+    Assert.Equal("00:1a:2b:3c:4d:5e", New LinkLayer.MacAddress(&H5E4D3C2B1A00UL).ToString)
+    Assert.Equal("10061: Connection refused", SocketErrorMsg.Get(SocketError.ConnectionRefused))
+    Assert.Equal("10013: AccessDenied", SocketErrorMsg.Get(SocketError.AccessDenied))
+  End Sub
+
   Private Class Peer
     Inherits ManagedTcp.Client
     Public ReadOnly Events As New BlockingCollection(Of String)
