@@ -70,7 +70,7 @@ Partial Public Class Program
         ' Returns Nothing when there is no device or the device has no IP address, and
         ' OpenCommConnection passes that on to Connect. An omitted Port arrives as 0, which is
         ' Nothing for Integer, and 0 selects 54491.
-        If Not Me.mDevice Is Nothing AndAlso Not Me.mDevice.IPAddress Is Nothing Then
+        If Not Me.mDevice Is Nothing AndAlso Me.mDevice.HasIPAddress Then
             If Port = 0 Then
                 Port = 54491
             End If
@@ -114,7 +114,7 @@ Partial Public Class Program
 
 	' Liefert cie Endpunkt des NetIO-Clients
 	Protected Function NetIOEndpoint(Optional ByVal Port As Integer = Nothing) As Net.IPEndPoint
-		If Not Me.mDevice Is Nothing AndAlso Not Me.mDevice.IPAddress Is Nothing Then
+		If Not Me.mDevice Is Nothing AndAlso Me.mDevice.HasIPAddress Then
 			' Same rule as CommEndpoint, with 54489 as the default port. Unlike CommEndpoint, this
 			' function is not overridable.
 			If Port = 0 Then Port = 54489

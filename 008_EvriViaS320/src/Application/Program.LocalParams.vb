@@ -213,7 +213,7 @@ Partial Public Class Program
     ''' neither throws KeyNotFoundException. If P is the list's own object nothing changes.
     ''' Otherwise its value is copied into the list's object and P is marked unmodified.
     ''' </summary>
-    Public Sub Activate(ByVal P As Param)
+    Public Sub Activate(ByVal P As Param) Implements IParamOwner.Activate
         Try
             Dim K As Param = Me.mConfigParamList(P.Name).Param
             If K IsNot P Then
@@ -233,7 +233,7 @@ Partial Public Class Program
     ''' A config param takes precedence over a read param with the same name. Any failure of the
     ''' second lookup returns Nothing.
     ''' </summary>
-    Public Function FindParam(ByVal Name As String) As Param
+    Public Function FindParam(ByVal Name As String) As Param Implements IParamOwner.FindParam
         Try
             Return Me.mConfigParamList(Name).Param
         Catch ex As KeyNotFoundException

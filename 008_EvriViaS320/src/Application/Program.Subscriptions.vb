@@ -80,7 +80,8 @@ Partial Public Class Program
 	End Sub
 
 	''' <summary>Alle Subscriptions starten</summary>
-	Public Sub StartSubscriptions()
+	''' <param name="Port">Port des Publishers im Controller; 0 behält den bisherigen (zuerst Subscriber.DefaultPort).</param>
+	Public Sub StartSubscriptions(Optional ByVal Port As Integer = Nothing)
 		Try
 			Me.AcquireWriterLock()
 			' Without a device or an IP address nothing changes, including the graph list.
@@ -106,7 +107,7 @@ Partial Public Class Program
 			' An empty list stops the subscriber instead of starting it with nothing to do.
 			If L.Count > 0 Then
 				Me.mSubscriber.SubscriptionList = L
-				Me.mSubscriber.Start()
+				Me.mSubscriber.Start(Port)
 			Else
 				Me.mSubscriber.Stop()
 			End If

@@ -80,6 +80,12 @@ Namespace Application
 
 #End Region
 
+        ''' <summary>The parameters are read in list order, one S320ReadParam each.</summary>
+        Public Sub New(ByVal P As Program, ByVal DataSet As Integer, ByVal DataOffs As Integer, ByVal List As Collections.ObjectModel.Collection(Of ReadParam))
+            MyBase.New(P, DataSet, DataOffs, List.Count * S320ReadParam.Size \ 4)
+            mReadParamList = List
+        End Sub
+
     End Class
 
 End Namespace

@@ -90,7 +90,7 @@ Namespace Controller
         <Browsable(False)> Public ReadOnly Property LinkConnectionState() As Network.ManagedTcp.Client.States
             Get
                 ' A disposed device reports Disconnected.
-                If LinkConnection Is Nothing Then Return Network.ManagedTcp.Client.States.Disconnected
+                If LinkConnection Is Nothing Then Return Network.ManagedTcp.Client.States.Closed
                 Return LinkConnection.State
             End Get
         End Property
@@ -338,7 +338,7 @@ Namespace Controller
         Public Function DiscoveredLinkState() As DiscoveredLinkStates
             ' Without SupportsLinkConnected the LinkConnected bit is ignored and the state is
             ' Unknown.
-            If (DiscoverFlags And DiscoverFlags.SupportsLinkConnected) = 0 Then Return DiscoveredLinkStates.Unknown
+            If (DiscoverFlags And DiscoverFlags.LinkConnectedSupported) = 0 Then Return DiscoveredLinkStates.Unknown
             If (DiscoverFlags And DiscoverFlags.LinkConnected) = 0 Then Return DiscoveredLinkStates.Disconnected
             Return DiscoveredLinkStates.Connected
         End Function

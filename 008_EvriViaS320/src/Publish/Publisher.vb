@@ -51,6 +51,12 @@ Public Class Publisher : Inherits MPThread
         mUpdateTimer.AutoReset = True
         mUpdateTimer.Interval = mSendTimeout.TotalMilliseconds
         mUpdateTimer.Start()
+        ReceiveAsync()
+    End Sub
+
+    Protected Overrides Sub Done(ByVal Param As Object)
+        mUpdateTimer.Dispose()
+        mSock.Close()
     End Sub
 
     Private Sub HandleAddDataSetMsg(ByVal M As AddDataSetMsg)
@@ -65,7 +71,7 @@ Public Class Publisher : Inherits MPThread
     Private Sub ReceiveAsync()
         Try
             mAsyncEventArgs.RemoteEndPoint = New IPEndPoint(IPAddress.Any, 0)
-            If Not Me.mSock.ReceiveMessageFromAsync(mAsyncEventArgs) Then ReceiveComplete(mSock, mAsyncEventArgs)
+            If Not Me.mSock.ReceiveFromAsync(mAsyncEventArgs) Then ReceiveComplete(mSock, mAsyncEventArgs)
         Catch E As SocketException
             mAsyncEventArgs.SocketError = E.SocketErrorCode
             ReceiveComplete(mSock, mAsyncEventArgs)
@@ -118,6 +124,25 @@ Public Class Publisher : Inherits MPThread
 
     Public Sub ForceUpdate()
         Me.Post(New UpdateMsg)
+    End Sub
+
+    ''' <summary>
+    ''' Publishes on UDP Port (at LocalAddress, or every local address) and starts at once. Unchanged
+    ''' data are sent again after SendTimeout, changed data no faster than MinTimeBetweenUpdates, and
+    ''' a subscription ends when it is not renewed within RequestTimeout.
+    ''' </summary>
+    Public Sub New(Optional ByVal Port As Integer = Subscriber.DefaultPort, Optional ByVal LocalAddress As IPAddress = Nothing)
+        DataSets = New DataSetList
+        mSendTimeout = TimeSpan.FromSeconds(1)
+        mMinTimeBetweenUpdates = TimeSpan.FromMilliseconds(100)
+        mRequestTimeout = TimeSpan.FromSeconds(5)
+        mSock = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
+        mSock.Bind(New IPEndPoint(If(LocalAddress, IPAddress.Any), Port))
+        mUpdateTimer = New Timer
+        mAsyncEventArgs = New SocketAsyncEventArgs
+        mAsyncEventArgs.SetBuffer(New Byte(1499) {}, 0, 1500)
+        AddHandler mAsyncEventArgs.Completed, AddressOf ReceiveComplete
+        StartManagerThread()
     End Sub
 
 #Region "Message-Klassen"

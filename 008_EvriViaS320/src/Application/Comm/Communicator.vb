@@ -3,7 +3,6 @@ Imports System.Collections.Specialized
 Imports System.Globalization
 Imports System.IO.IOException
 Imports System.Net.Sockets
-Imports EvriVia.Application
 Imports System.IO
 Imports EvriVia.Logging
 Imports EvriVia.Network
@@ -561,7 +560,7 @@ Public Class Communicator
       Return
     End If
     mState = States.Initializing
-    If mCommConnection.State <> Client.States.StateConnected Then
+    If mCommConnection.State <> Client.States.Connected Then
       InitDone("Keine Comm-Verbindung!")
       Return
     End If
@@ -589,7 +588,7 @@ Public Class Communicator
       Log.WriteDebug(Me, "Keine zu lesenden Parameter vorhanden")
       Return
     End If
-    If mCommConnection.State <> Client.States.StateConnected Then
+    If mCommConnection.State <> Client.States.Connected Then
       ReadDone("Keine Comm-Verbindung!")
       Return
     End If
@@ -604,7 +603,7 @@ Public Class Communicator
     End If
     mState = States.Dumping
     mDumpFile = M.Output
-    If mCommConnection.State <> Client.States.StateConnected Then
+    If mCommConnection.State <> Client.States.Connected Then
       DumpDone("Keine Comm-Verbindung!")
       Return
     End If
@@ -641,7 +640,7 @@ Public Class Communicator
       Log.WriteDebug(Me, "Keine geänderten Parameter vorhanden")
       Return
     End If
-    If mCommConnection.State <> Client.States.StateConnected Then
+    If mCommConnection.State <> Client.States.Connected Then
       WriteDone("Keine Comm-Verbindung!")
       Return
     End If
@@ -658,7 +657,7 @@ Public Class Communicator
     mLineCount = M.LineCount
     ' mLines stays Nothing when no line count is given, so RequestDoneData then carries Nothing.
     If mLineCount > 0 Then mLines = New StringCollection()
-    If mCommConnection.State <> Client.States.StateConnected Then
+    If mCommConnection.State <> Client.States.Connected Then
       RequestDone("Keine Comm-Verbindung!")
       Return
     End If
@@ -714,7 +713,7 @@ Public Class Communicator
   Private Sub HandleCommStateChangedMsg(ByVal M As Communicator.CommStateChangedMsg)
     ' Any state other than connected ends the running action with an error. An idle communicator
     ' ignores the change.
-    If M.NewState <> Client.States.StateConnected Then
+    If M.NewState <> Client.States.Connected Then
       Select Case mState
 
         Case States.Initializing

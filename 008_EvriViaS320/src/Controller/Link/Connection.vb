@@ -58,11 +58,9 @@ Namespace Controller.Link
       MyBase.OnSendComplete(UserToken)
       If UserToken Is Nothing Then Exit Sub
       Dim C As Request = DirectCast(UserToken, Request)
-      If C.Msg.IsUnsolicited Then Exit Sub ' Unaufgeforderte Meldungen sind einseitig...
       If Not mCurrentRequest Is Nothing Then RaiseCommError("OnSendComplete", "Eine Nachricht wurde versendet, ohne die Antwort auf die letzte abzuwarten")
       ' Only one request can be outstanding. The slot is filled when the send completes, not when
-      ' Send is called, and unsolicited messages never take it because the controller does not
-      ' answer them.
+      ' Send is called. The controller answers every request, SendString included.
       mCurrentRequest = C
     End Sub
 
