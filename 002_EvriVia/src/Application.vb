@@ -460,7 +460,7 @@ Public NotInheritable Class Application
         End Function
 
         ''' <summary>Schreibvorgang starten</summary>
-        Public Overridable Sub WriteModifiedParams(Optional ByVal Method As Comm.Communicator.ActivationMethod = Comm.Communicator.ActivationMethod.Auto)
+        Public Overridable Sub WriteModifiedParams(Optional ByVal Method As Comm.Communicator.ActivationMethod = Comm.Communicator.ActivationMethod.Activate)
             Program.WriteModifiedParams(Method)
             ' The state becomes Active only after the program call returns, so a call that
             ' throws leaves the previous state in place.
@@ -767,7 +767,7 @@ Public NotInheritable Class Application
 
         ''' <summary>Alle geänderten Parameter aus allen Modulen senden</summary>
         ''' <param name="Method">Aktivierungsmethode</param>
-        Public Sub WriteModifiedParams(Optional ByVal Method As Comm.Communicator.ActivationMethod = Comm.Communicator.ActivationMethod.Auto)
+        Public Sub WriteModifiedParams(Optional ByVal Method As Comm.Communicator.ActivationMethod = Comm.Communicator.ActivationMethod.Activate)
             For Each S In Me
                 S.WriteModifiedParams(Method)
             Next S
