@@ -75,7 +75,7 @@ Public Class CommWindowControl
             Return mBufferedLines
         End Get
         Set(ByVal value As Integer)
-            If mBufferedLines > 3 AndAlso mBufferedLines <= 30000 Then
+            If value > 3 AndAlso value <= 30000 Then
                 mBufferedLines = value
             Else
                 Throw New ArgumentOutOfRangeException("Val", "Ungültiger Wert für BufferedLines")
@@ -109,7 +109,7 @@ Public Class CommWindowControl
     Private Function ShouldSerializeTerminalFont() As Boolean
         Return mTerminalFont IsNot Nothing
     End Function
-    Private Sub ResetLabelFont()
+    Private Sub ResetTerminalFont()
         TerminalFont = Nothing
     End Sub
     Private mTerminalFont As System.Drawing.Font

@@ -40,6 +40,27 @@ Public Class S320DisplayControl
 
 #Region " Designer Code "
 
+    ''' <summary>
+    ''' Large repeats the designer's layout; Small is the same layout at half scale, the size of the
+    ''' small images.
+    ''' </summary>
+    Shared Sub New()
+        LargeDisplayPositions = New DisplayPositions With { _
+            .SevenSegmentDisplay0Pos = New Point(10, 10), .SevenSegmentDisplay1Pos = New Point(10, 115), _
+            .SevenSegmentDisplay2Pos = New Point(10, 220), .AlphaNumericDisplay0Pos = New Point(280, 10), _
+            .AlphaNumericDisplay1Pos = New Point(280, 115), .AlphaNumericDisplay2Pos = New Point(280, 220), _
+            .F1ButtonPos = New Point(319, 57), .F2ButtonPos = New Point(319, 162), .F3ButtonPos = New Point(319, 267), _
+            .LeftButtonPos = New Point(10, 290), .RightButtonPos = New Point(70, 290), .LogoPos = New Point(129, 320), _
+            .Size = New Size(420, 380)}
+        SmallDisplayPositions = New DisplayPositions With { _
+            .SevenSegmentDisplay0Pos = New Point(5, 5), .SevenSegmentDisplay1Pos = New Point(5, 57), _
+            .SevenSegmentDisplay2Pos = New Point(5, 110), .AlphaNumericDisplay0Pos = New Point(140, 5), _
+            .AlphaNumericDisplay1Pos = New Point(140, 57), .AlphaNumericDisplay2Pos = New Point(140, 110), _
+            .F1ButtonPos = New Point(159, 28), .F2ButtonPos = New Point(159, 81), .F3ButtonPos = New Point(159, 133), _
+            .LeftButtonPos = New Point(5, 145), .RightButtonPos = New Point(35, 145), .LogoPos = New Point(64, 160), _
+            .Size = New Size(210, 190)}
+    End Sub
+
 #End Region
 
 #End Region
@@ -204,6 +225,19 @@ Public Class S320DisplayControl
 
     Protected Overrides Sub OnParentChanged(ByVal e As System.EventArgs)
         MyBase.OnParentChanged(e)
+        HookForm()
+    End Sub
+
+    ''' <summary>
+    ''' The control may join its panel before the panel joins the form; once the handle exists the
+    ''' control sits on its form.
+    ''' </summary>
+    Protected Overrides Sub OnHandleCreated(ByVal e As System.EventArgs)
+        MyBase.OnHandleCreated(e)
+        HookForm()
+    End Sub
+
+    Private Sub HookForm()
         Dim Form As Form = Me.FindForm
 
         ' OnParentChanged fires on every reparenting. Skipping the same form avoids attaching the
@@ -295,13 +329,13 @@ Public Class S320DisplayControl
                 ' Each display reads as many columns as its own Digits. The incoming arrays must
                 ' hold at least that many for rows 0 to 2.
                 For J As Integer = 0 To .Digits - 1
-                    .Item(J) = D.LeftDisplayData(I, J)
+                    .Code(J) = D.LeftDisplayData(I, J)
                 Next
             End With
 
             With RightDisplays(I)
                 For J As Integer = 0 To .Digits - 1
-                    .Item(J) = D.RightDisplayData(I, J)
+                    .Code(J) = D.RightDisplayData(I, J)
                 Next
             End With
         Next

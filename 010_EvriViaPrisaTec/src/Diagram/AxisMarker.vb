@@ -312,9 +312,9 @@ Namespace Diagram
 		#Region "Konstruktoren"
 
 		Public Sub New(Id as String, Owner As Axis, Color As Color, Label As String, Alignment As LabelAlignment)
+			mId = Id
 			Me.Owner = Owner
 			Me.Value = Value
-			mId = Id
 			mMarkerColor = Color
 			mLabel = Label
 			mLabelAlign = Alignment
@@ -329,10 +329,10 @@ Namespace Diagram
 		End Sub
 
 		Public Sub New(Id As String, Owner As Axis, Value As Double, Color As Color, Label As String, Alignment As LabelAlignment)
+			mId = Id
 			Me.Owner = Owner
 			' Value is assigned after Owner, so it is converted to SI with the owner axis's unit.
 			Me.Value = Value
-			mId = Id
 			mMarkerColor = Color
 			mLabel = Label
 			mLabelAlign = Alignment

@@ -196,7 +196,7 @@ Namespace Diagram
 			Return P
 		End Function
 
-		Public Function FromSI(C As Drawing.Point) As System.Windows.Point
+		Public Function FromSI(C As System.Windows.Point) As System.Windows.Point
 			Dim P = new System.Windows.Point (mXAxis.FromSI(C.X), mYAxis.FromSI(C.Y))
 			Return P
 		End Function

@@ -322,7 +322,7 @@ Namespace Diagram
         End Sub
 
         Public Sub AddCoordinateSystem(ByVal CS As CoordinateSystem)
-            mCoordinateSystemList.Add(CS)
+            CS.Owner = Me
             NeedRedraw = True
         End Sub
 
@@ -344,7 +344,7 @@ Namespace Diagram
         End Sub
 
         Public Sub AddGraph(ByVal G As Graph)
-            mGraphList.Add(G)
+            G.Owner = Me
             Me.NeedRedraw = True
         End Sub
 
@@ -382,6 +382,23 @@ Namespace Diagram
             End If
             e.Graphics.DrawImage(mCanvas.Bitmap, New Point(0, 0))
         End Sub
+#End Region
+
+#Region " Constructor "
+
+        Public Sub New()
+            InitializeComponent()
+            mHeader = "Diagram"
+            mHeaderSize = 16.0F
+            mHeaderColor = Drawing.Color.Black
+            mSpace = New Padding(50, 50, 50, 40)
+            MyBase.BackColor = Drawing.Color.White
+            mCoordinateSystemList = New CoordinateSystemList
+            mGraphList = New Collection(Of Graph)
+            mCanvas = New Canvas(Me, Width, Height)
+            mNeedRedraw = True
+        End Sub
+
 #End Region
 
     End Class

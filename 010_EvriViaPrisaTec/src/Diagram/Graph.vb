@@ -436,6 +436,17 @@ Namespace Diagram
         End Sub
 #End Region
 
+#Region " Constructor "
+
+        Public Sub New()
+            mCoordinates = New PointList(Me, 1000)
+            mColor = Drawing.Color.Black
+            mLineWidth = 1.0F
+            mDotSize = 3.0F
+        End Sub
+
+#End Region
+
     End Class
 
 End Namespace
