@@ -52,6 +52,8 @@ Namespace ManagedTcp
         Private Sub HandleDisconnectRequest(ByVal R As DisconnectRequest)
             If mState = States.Connected Then
                 State = States.Disconnecting
+                ' Shutdown and Close instead of DisconnectAsync, after which a peer under Mono does
+                ' not always see the close. The completion still takes the usual path.
                 Try
                     mSock.Shutdown(SocketShutdown.Both)
                 Catch E As SocketException
