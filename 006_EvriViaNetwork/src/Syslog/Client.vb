@@ -193,7 +193,7 @@ Public Class Client
 
 
         ' Teile der Meldung zusammensammeln
-        Data = Timestamp.ToString(DateTime.Now).ToString() & " " & Msg
+        Data = Timestamp.ToString(DT).ToString() & " " & Msg
 
         ' An alle Empfänger senden
         For Each T As Target In mServerList
@@ -211,7 +211,7 @@ Public Class Client
             SB.Append(">"c)
 
             ' Zeitstempel
-            SB.Append(Timestamp.ToString(DateTime.Now).ToString())
+            SB.Append(Timestamp.ToString(DT).ToString())
             SB.Append(" "c)
 
             ' Hostname
