@@ -181,6 +181,7 @@ Public Class Subscriber
           Dim N As Integer = S.Socket.Receive(Buf)
           S.Receive(New RawData(Buf, N))
         Catch ex As SocketException
+        Catch ex As ObjectDisposedException
         End Try
       Next
       For Each S As Subscription In L
