@@ -461,17 +461,17 @@ Public NotInheritable Class Application
 
         ''' <summary>Schreibvorgang starten</summary>
         Public Overridable Sub WriteModifiedParams(Optional ByVal Method As Comm.Communicator.ActivationMethod = Comm.Communicator.ActivationMethod.Activate)
-            Program.WriteModifiedParams(Method)
-            ' The state becomes Active only after the program call returns, so a call that
-            ' throws leaves the previous state in place.
+            ' Active is set before the call, since the program may report the completion on its
+            ' own thread before the call returns.
             mWriteParamState = S320CommState.Active
+            Program.WriteModifiedParams(Method)
         End Sub
 
         ''' <summary>Lesevorgang starten</summary>
         Public Overridable Sub ReadParams(ByVal List As CoreParamList)
-            Program.ReadParams(List)
-            ' As with writing, a throwing read call leaves the previous state.
+            ' As with writing, Active comes before the call.
             mReadParamState = S320CommState.Active
+            Program.ReadParams(List)
         End Sub
 
         ''' <summary> Laufende Parameter Verbindung abbrechen</summary>
