@@ -3,7 +3,9 @@ Imports System.Globalization
 Imports EvriVia.PrisaTec
 Imports EvriVia.Scientific
 Imports EvriVia.S320.Application
+Imports EvriVia.S320.Controller
 Imports EvriVia.S320.Controller.Link
+Imports EvriVia.S320Standin
 Imports Dia = EvriVia.PrisaTec.Diagram
 
 Public Class PrisaTecTests
@@ -15,6 +17,29 @@ Public Class PrisaTecTests
 
   Private Shared Function Child(C As Control, Name As String) As Control
     Return C.Controls.Find(Name, True)(0)
+  End Function
+
+  ' Calls a protected On... method, as a key or a mouse click on the control would.
+  Private Shared Sub Raise(C As Control, Method As String, E As EventArgs)
+    C.GetType().GetMethod(Method, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(C, {E})
+  End Sub
+
+  Private Shared Sub WaitFor(Cond As Func(Of Boolean), What As String)
+    Dim Until As Date = Date.UtcNow.AddSeconds(6)
+    While Not Cond()
+      Assert.True(Date.UtcNow < Until, What & " not seen within 6 s")
+      System.Windows.Forms.Application.DoEvents()
+      System.Threading.Thread.Sleep(20)
+    End While
+  End Sub
+
+  ' The stand-in controller on 127.0.0.1: Link and display at Base, Comm Base+1, NetIO Base+2,
+  ' publisher Base+3 (this class uses 35000-35999).
+  Private Shared Function Standin(Base As Integer) As StandinController
+    Dim S As New StandinController({"--address", "127.0.0.1", "--port", CStr(Base), "--comm-port", CStr(Base + 1),
+                                    "--netio-port", CStr(Base + 2), "--publish-port", CStr(Base + 3)})
+    S.Start()
+    Return S
   End Function
 
   ' A 400 x 300 diagram whose drawing area (50..350, 40..250 upward) shows 0..10 on both axes.
@@ -165,6 +190,54 @@ Public Class PrisaTecTests
       Dim F1 As Object = Child(C, "F1Button")
       Assert.True(F2.RemPressed)
       Assert.False(F1.RemPressed)
+    End Using
+  End Sub
+  <Fact>
+  Public Sub CtrlClickLocksAKeyThatReachesTheDevice()
+    Dim Link As New DisplayConnection
+    Using S = Standin(35010), F As New Form, P As New Panel, C As New S320DisplayControl
+      P.Controls.Add(C)
+      F.Controls.Add(P)
+      F.Show()
+      Try
+        Link.Connect("127.0.0.1", 35010)
+        C.Connection = Link
+        Dim F1 As Control = Child(C, "F1Button")
+        Dim Click As New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)
+        Raise(F, "OnKeyDown", New KeyEventArgs(Keys.ControlKey Or Keys.Control))
+        Raise(F1, "OnMouseDown", Click)
+        Raise(F1, "OnMouseUp", Click)
+        Raise(F, "OnKeyUp", New KeyEventArgs(Keys.ControlKey))
+        Assert.Equal(S320DisplayControl.Keys.F1, C.KeyMask)
+        WaitFor(Function() S.Keys = S320DisplayControl.Keys.F1, "the locked F1 at the stand-in")
+        Raise(F1, "OnMouseDown", Click)
+        Raise(F1, "OnMouseUp", Click)
+        Assert.Equal(S320DisplayControl.Keys.None, C.KeyMask)
+        WaitFor(Function() S.Keys = 0, "F1 released at the stand-in")
+      Finally
+        C.Connection = Nothing
+        Link.Disconnect()
+        System.Windows.Forms.Application.DoEvents()
+      End Try
+    End Using
+  End Sub
+
+  <Fact>
+  Public Sub CommWindowSendsATypedLineAndShowsTheAnswer()
+    Using S = Standin(35000), P As New Program(New Device("3200001", 35000) With {.IPAddress = Net.IPAddress.Loopback}),
+          F As New Form, W As New CommWindowControl(P)
+      F.Controls.Add(W)
+      F.Show()
+      Dim Input As Control = Child(W, "InputLine")
+      Assert.False(Input.Enabled)
+      P.OpenCommConnection(35001)
+      WaitFor(Function() Input.Enabled, "the connected state")
+      Input.Text = "B0001"
+      Raise(Input, "OnKeyPress", New KeyPressEventArgs(ChrW(Keys.Enter)))
+      Assert.Equal("", Input.Text)
+      WaitFor(Function() Child(W, "OutputWindow").Text.Contains("B0001=10"), "the answer")
+      P.CloseCommConnection()
+      WaitFor(Function() Not Input.Enabled, "the closed state")
     End Using
   End Sub
 End Class
