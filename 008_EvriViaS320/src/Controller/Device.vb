@@ -89,7 +89,7 @@ Namespace Controller
 
         <Browsable(False)> Public ReadOnly Property LinkConnectionState() As Network.ManagedTcp.Client.States
             Get
-                ' A disposed device reports Disconnected.
+                ' A disposed device reports Closed.
                 If LinkConnection Is Nothing Then Return Network.ManagedTcp.Client.States.Closed
                 Return LinkConnection.State
             End Get
