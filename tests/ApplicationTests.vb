@@ -24,6 +24,7 @@ Public Class AppFixture
   Public StartupBoxes As List(Of String)
   Public IniPorts As String
   Public Failed As Boolean
+  Private ReadOnly Listener As New Capture With {.Q = Logged}
 
   Private Class Capture : Inherits LogListener
     Public Q As ConcurrentQueue(Of String)
@@ -52,9 +53,11 @@ Public Class AppFixture
       "[Controllers]", "ctl1=3200001", "ctl2=3200002",
       "[ctl1]", "LinkPort=45100", "CommPort=45101", "NetIOPort=45102", "MandatoryConnections=Link, Comm, NetIO, PubSub", "ParamFile=params.txt",
       "[ctl2]", "LinkPort=45110", "CommPort=45111", "MandatoryConnections=Link, Comm", "ParamFile=params.txt"})
-    Log.AddListener(New Capture With {.Q = Logged})
+    Log.AddListener(Listener)
     Dim Args As New ObjectModel.ReadOnlyCollection(Of String)({"--appdir", Dir})
-    ' Startup names its thread, which a test thread may already have: it runs on its own.
+    ' Startup appends to the command line that an earlier Startup of this process left, and names its
+    ' thread, which a test thread may already have: it runs on its own.
+    Application.CommandLine.Clear()
     Dim T As New Thread(Sub() StartupBoxes = ApplicationTests.CloseBoxes(
       Sub() Failed = Application.Startup(Args, Application.StartupOptions.ReadOnlyDataDir, Nothing, "apptest")))
     T.Start()
@@ -69,6 +72,7 @@ Public Class AppFixture
 
   Public Sub Dispose() Implements IDisposable.Dispose
     Application.RemoveAllControllers()
+    Log.RemoveListener(Listener)
     Syslog.Close()
   End Sub
 End Class
