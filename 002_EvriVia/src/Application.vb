@@ -1491,7 +1491,8 @@ Public NotInheritable Class Application
             If mDataDir Is Nothing Then
                 If (Options And StartupOptions.UseTopLevelDir) = StartupOptions.None Then
                     ' The default data directory is %APPDATA%\<Project>. Only this default is
-                    ' created when missing, and a failure to create it aborts startup.
+                    ' created when missing (not with ReadOnlyDataDir), and a failure to create it
+                    ' aborts startup (not with AllowAllDataDirs).
                     mDataDir = GetEnv("APPDATA")
                     If mDataDir IsNot Nothing Then
                         mDataDir = My.Computer.FileSystem.CombinePath(mDataDir, mProject)
