@@ -1,11 +1,23 @@
 #!/usr/bin/env bash
-# Builds every part and runs all tests under Mono (with Xvfb for the forms).
+# Builds every part and runs all tests under Mono (with Xvfb for the forms); as root, the
+# discovery tests then run inside network namespaces (tests/netns.sh).
 set -eu
 cd "$(dirname "$0")/.."
 dotnet build EvriVia.slnx -nologo -v q
 export MONO_IOMAP=all
 RUNNER="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 rc=0
+rm -f tests/bin/results*.xml
 xvfb-run -a mono "$RUNNER" tests/bin/Debug/EvriVia.Tests.dll -parallel none -notrait Category=Discovery -xml tests/bin/results.xml "$@" || rc=$?
-python3 -c "import xml.etree.ElementTree as E; a=E.parse('tests/bin/results.xml').getroot().find('assembly'); print('tests: %s passed, %s failed' % (a.get('passed'), int(a.get('failed')) + int(a.get('errors'))))"
+if [ $# -eq 0 ] && [ "$(id -u)" = 0 ] && command -v ip >/dev/null; then
+  bash tests/netns.sh -xml tests/bin/results-netns.xml || rc=$?
+else
+  echo "discovery tests skipped: they need root and ip (network namespaces)"
+fi
+python3 -c "
+import glob, xml.etree.ElementTree as E
+p = f = 0
+for n in glob.glob('tests/bin/results*.xml'):
+    a = E.parse(n).getroot().find('assembly'); p += int(a.get('passed')); f += int(a.get('failed')) + int(a.get('errors'))
+print('tests: %d passed, %d failed' % (p, f))"
 exit $rc
