@@ -95,6 +95,11 @@ Namespace ManagedTcp
         ''' </summary>
         Private Sub HandleReceiveCompleteNotification(ByVal N As ReceiveCompleteNotification)
             If N.Args IsNot mReceiveEventArgs OrElse mState <> States.Connected Then Return
+            ' A reply may complete before the send it answers: it waits until OnSendComplete has run.
+            If mSending Then
+                mInternalQueue.Put(N)
+                Return
+            End If
             If N.Args.SocketError <> SocketError.Success Then
                 EnterErrorState(N.Args.SocketError)
             ElseIf N.Args.BytesTransferred = 0 Then
