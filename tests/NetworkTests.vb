@@ -45,10 +45,10 @@ Public Class NetworkTests
       Log.AddListener(L)
       Try
         Log.WriteError(Log.CreateFacility("NetTest"), "disk full")
-        Dim M As Msg
+        Dim M As Msg, Until As Date = Date.UtcNow.AddSeconds(5)
         Do
           M = [Next](Got)
-        Loop Until M.Msg.Contains("disk full")
+        Loop Until M.Msg.Contains("disk full") OrElse Date.UtcNow > Until
         Assert.Equal("rd320:NetTest: disk full", M.Msg)
         Assert.Equal(Severity.Error, M.Severity.Value)
         Assert.Equal(Facility.Local1, M.Facility.Value)

@@ -237,10 +237,10 @@ Public Class S320Tests
         Assert.Equal(0, Take(Got).Keys)
         C.Keys = 1 ' F1
         WaitFor(Function() S.Keys = 1, "key at the device")
-        Dim D As DisplayData
+        Dim D As DisplayData, Until As Date = Date.UtcNow.AddSeconds(5)
         Do
           D = Take(Got)
-        Loop Until D.Keys = 1
+        Loop Until D.Keys = 1 OrElse Date.UtcNow > Until
         Assert.Equal(AscW("F"c), CInt(D.RightDisplayData(1, 0)))
         Assert.NotEqual(0, CInt(D.LeftDisplayData(1, 5)))
       Finally

@@ -29,4 +29,4 @@ ip netns exec $S mono stubs/S320Controller/bin/Debug/S320Controller.exe --addres
 PID=$!
 for i in $(seq 50); do grep -q "stand-in" "$LOG" && break; sleep 0.2; done
 cat "$LOG"
-ip netns exec $C xvfb-run -a mono "$RUNNER" "${TESTS_DLL:-tests/bin/Debug/EvriVia.Tests.dll}" -parallel none -trait Category=Discovery "$@"
+ip netns exec $C timeout 600 xvfb-run -a mono "$RUNNER" "${TESTS_DLL:-tests/bin/Debug/EvriVia.Tests.dll}" -parallel none -trait Category=Discovery "$@"

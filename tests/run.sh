@@ -8,7 +8,7 @@ export MONO_IOMAP=all
 RUNNER="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 rc=0
 rm -f tests/bin/results*.xml
-xvfb-run -a mono "$RUNNER" tests/bin/Debug/EvriVia.Tests.dll -parallel none -notrait Category=Discovery -xml tests/bin/results.xml "$@" || rc=$?
+timeout 1200 xvfb-run -a mono "$RUNNER" tests/bin/Debug/EvriVia.Tests.dll -parallel none -notrait Category=Discovery -xml tests/bin/results.xml "$@" || rc=$?
 if [ $# -eq 0 ] && [ "$(id -u)" = 0 ] && command -v ip >/dev/null; then
   bash tests/netns.sh -xml tests/bin/results-netns.xml || rc=$?
 else
