@@ -14,6 +14,9 @@ Public Class CoreTests
       Assert.Same(Box.CancelButton, Box.AcceptButton)
       Assert.Same(Core.MessageBox.QuestionIcon, Box.Icon)
     End Using
+    Using Box As New Core.MessageBox(New String("x"c, 150), Core.MsgBoxStyle.Critical)
+      Assert.True(Box.Width > 500, "a long line widens the box")
+    End Using
   End Sub
 
   <Fact>

@@ -259,9 +259,9 @@ Public Class MessageBox
       Dim Size As System.Drawing.Size = TextBox.PreferredSize
       If Size.Width > TextBox.Width Then
         ' The form grows by the overflow, e.g. a preferred width of 500 against a 333-wide box
-        ' adds 167; past MaximumSize a scrollbar is used instead.
+        ' adds 167; past a MaximumSize that is set (0 is none) a scrollbar is used instead.
         Dim w As Integer = Width + Size.Width - TextBox.Width
-        If w > MaximumSize.Width Then
+        If MaximumSize.Width > 0 AndAlso w > MaximumSize.Width Then
           TextBox.ScrollBars = TextBox.ScrollBars Or ScrollBars.Horizontal
           Width = MaximumSize.Width
         Else
@@ -270,7 +270,7 @@ Public Class MessageBox
       End If
       If Size.Height > TextBox.Height Then
         Dim h As Integer = Height + Size.Height - TextBox.Height
-        If h > MaximumSize.Height Then
+        If MaximumSize.Height > 0 AndAlso h > MaximumSize.Height Then
           TextBox.ScrollBars = TextBox.ScrollBars Or ScrollBars.Vertical
           Height = MaximumSize.Height
         Else
