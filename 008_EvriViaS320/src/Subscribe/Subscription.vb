@@ -13,7 +13,6 @@ Namespace Subscribe
 Public MustInherit Class Subscription
   Implements IDisposable
 
-  Public Delegate Sub DataChangedDelegate(ByVal Source As Subscription)
   Public Event DataChanged(ByVal Source As Subscription)
 
   Protected mProgram As Program

@@ -83,7 +83,6 @@ Namespace Controller.Link
   ''' raises NewDataEvent for every display datagram the device answers with.
   ''' </summary>
   Public Class DisplayConnection
-    Public Delegate Sub NewDataDelegate(ByVal Sender As IPAddress, ByVal Data As DisplayData)
     Public Event NewDataEvent(ByVal Sender As IPAddress, ByVal Data As DisplayData)
 
     Private mLock As New Object
