@@ -196,6 +196,19 @@ Public Class ScientificTests
     Assert.Throws(Of FormatException)(Sub() Unit.Parse("Nonsense:x"))
     Assert.Throws(Of ArgumentOutOfRangeException)(Function() New Scaler(0, 1))
   End Sub
+
+  <Fact>
+  Public Sub ScalerInvertAndCombineFollowFwd()
+    Dim S1 As New Scaler(1000, 3), S2 As New Scaler(4, 10)
+    Assert.Equal(S1.Rev(7), Scaler.Invert(S1).Fwd(7), 9)
+    Dim I = CType(S1.Clone(), Scaler)
+    I.Invert()
+    Assert.Equal(S1.Rev(7), I.Fwd(7), 9)
+    Assert.Equal(S2.Fwd(S1.Fwd(5000)), Scaler.Combine(S1, S2).Fwd(5000), 9)
+    Dim C = CType(S1.Clone(), Scaler)
+    C.Combine(S2)
+    Assert.Equal(S2.Fwd(S1.Fwd(5000)), C.Fwd(5000), 9)
+  End Sub
 End Class
 
 Public Class UtilTests
@@ -219,7 +232,12 @@ Public Class UtilTests
       Dim T As New Trans(B, Function(Args) Allowed)
       T.Actions.Add(Sub(Args) Log.Add("act " & Args(0).ToString))
       A.Transitions.Add(7, T)
-      InitStateMachine(A)
+      ' A is the start state of a parent, which alone handles event 8.
+      Dim Parent As New State(0)
+      Parent.ChildStates.Add(A)
+      Parent.StartState = A
+      Parent.Transitions.Add(8, New Trans(New State(3)))
+      InitStateMachine(Parent)
     End Sub
   End Class
 
@@ -236,6 +254,13 @@ Public Class UtilTests
     Assert.Equal(2, M.CurrStateId)
     Assert.Equal(2, Done)
     Assert.Equal(New String() {"enter A", "exit A", "act y", "enter B"}, M.Log.ToArray)
+  End Sub
+
+  <Fact>
+  Public Sub EventThatTheStateLeavesGoesToItsParent()
+    Dim M As New Machine
+    Assert.True(M.Execute(8, New Object() {}).HasTriggered)
+    Assert.Equal(3, M.CurrStateId)
   End Sub
 
   Private Class Owner : Implements IParamOwner
@@ -298,5 +323,15 @@ Public Class UtilTests
     Assert.Throws(Of EndOfStreamException)(Sub() R.ReadU8())
     Assert.True(New Range(Of Integer)(1, 3).Contains(3))
     Assert.Throws(Of ArgumentException)(Function() New Range(Of Integer)(3, 1))
+  End Sub
+
+  <Fact>
+  Public Sub RangesOverlapAndEqualContentsHashAlike()
+    Assert.True(New Range(Of Integer)(1, 10).Overlaps(New Range(Of Integer)(3, 5)))
+    Assert.True(New Range(Of Integer)(3, 5).Overlaps(New Range(Of Integer)(5, 8)))
+    Assert.False(New Range(Of Integer)(1, 2).Overlaps(New Range(Of Integer)(3, 5)))
+    Dim W As New RawData ' its buffer is longer than what it holds
+    W.WriteString("ab")
+    Assert.Equal(New RawData(W.ToArray).HashValue, W.HashValue)
   End Sub
 End Class

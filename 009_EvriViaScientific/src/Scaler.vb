@@ -64,27 +64,27 @@ Public Class Scaler
 
   ''' <summary>Combine: X=S2(S1(X))</summary>
   Public Sub Combine(ByVal S As Scaler)
+    ' Offset is multiplied by the Factor before it is multiplied itself, so these two statements
+    ' must not swap.
+    Offset += (S.Offset * Factor)
     Factor *= S.Factor
-    ' Offset is divided by the Factor already multiplied above, so these two statements must not
-    ' swap.
-    Offset += (S.Offset / Factor)
     Return
   End Sub
   ''' <summary>Combine: X=S2(S1(X))</summary>
   Public Shared Function Combine(ByVal S1 As Scaler, ByVal S2 As Scaler) As Scaler
-    Return New Scaler((S1.Factor * S2.Factor), (S1.Offset + (S2.Offset / S1.Factor)))
+    Return New Scaler((S1.Factor * S2.Factor), (S1.Offset + (S2.Offset * S1.Factor)))
   End Function
 
   ''' <summary>Invert scaler</summary>
   Public Sub Invert()
-    'inverse function: 1/( (x - oa) * f) =1/ (x f - oa f)
-    Offset = -Offset * Factor
+    'inverse function: x f + o = (x - (-o / f)) / (1 / f)
+    Offset = -Offset / Factor
     ' Offset above was computed from the old Factor, so Factor is replaced only afterwards.
     Factor = 1 / Factor
     Return
   End Sub
   ''' <summary>Invert scaler</summary>
   Public Shared Function Invert(ByVal S As Scaler) As Scaler
-    Return New Scaler(1 / S.Factor, -S.Offset * S.Factor)
+    Return New Scaler(1 / S.Factor, -S.Offset / S.Factor)
   End Function
 End Class

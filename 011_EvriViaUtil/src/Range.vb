@@ -55,9 +55,11 @@ Public Class Range(Of T As IComparable(Of T))
     End Function
 
     Public Function Overlaps(ByVal R As IRange(Of T)) As Boolean Implements IRange(Of T).Overlaps
-        ' Two ranges overlap here when Start or End of this range lies in R, bounds inclusive,
-        ' so [1:3] and [3:5] overlap.
+        ' Two ranges overlap when either contains a bound of the other, bounds inclusive, so
+        ' [1:3] and [3:5] overlap, and so do [1:10] and [3:5].
         If R.Contains(mStart) OrElse R.Contains(mEnd) Then Return True
+        Dim Other As Range(Of T) = TryCast(R, Range(Of T))
+        If Other IsNot Nothing AndAlso (Contains(Other.Start) OrElse Contains(Other.End)) Then Return True
         Return False
     End Function
 

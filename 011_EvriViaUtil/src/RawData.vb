@@ -210,9 +210,9 @@ Public Class RawData
     ''' Berechnet den Hash-Wert.
     ''' </summary>
     Public Function HashValue() As Byte()
-        ' GetBuffer returns the whole array, so the hash covers its full capacity, which for
-        ' the growable constructor can exceed Length.
-        Return HashGen.ComputeHash(GetBuffer)
+        ' GetBuffer returns the whole array, whose capacity can exceed Length, so only the Length
+        ' bytes that this RawData holds are hashed.
+        Return HashGen.ComputeHash(GetBuffer, 0, CInt(Length))
     End Function
 
 End Class

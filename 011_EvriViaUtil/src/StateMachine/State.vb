@@ -162,7 +162,7 @@ Namespace StateMachine
         ''' <param name="EventID">EreignisId </param>
         ''' <param name="Args">Übergabewert</param>
         Friend Function Dispatch(ByVal EventID As Integer, ByVal Args As Object()) As TransResult
-            ' Only this state's own transitions are searched for the event.
+            ' This state's own transitions are searched first, then its parents' in turn.
             Return Dispatch(Me, EventID, Args)
         End Function
 
@@ -179,7 +179,9 @@ Namespace StateMachine
                 Next
             End If
 
-            ' If none fired, R reports HasTriggered False.
+            ' An event that none of them handles goes on to the parent state, with the same Origin. If
+            ' none fired up to the root, R reports HasTriggered False.
+            If (Not R.HasTriggered AndAlso mParentState IsNot Nothing) Then R = mParentState.Dispatch(Origin, EventID, Args)
             Return R
         End Function
 
