@@ -51,8 +51,8 @@ Public Class AppFixture
       "[LogFacilities]", "Application=1",
       "[Aliases]", "Main=ctl1",
       "[Controllers]", "ctl1=3200001", "ctl2=3200002",
-      "[ctl1]", "LinkPort=45100", "CommPort=45101", "NetIOPort=45102", "MandatoryConnections=Link, Comm, NetIO, PubSub", "ParamFile=params.txt",
-      "[ctl2]", "LinkPort=45110", "CommPort=45111", "MandatoryConnections=Link, Comm", "ParamFile=params.txt"})
+      "[ctl1]", "LinkPort=45100", "CommPort=45101", "NetIOPort=45102", "ParamFile=params.txt",
+      "[ctl2]", "LinkPort=45110", "CommPort=45111", "ParamFile=params.txt"})
     Log.AddListener(Listener)
     Dim Args As New ObjectModel.ReadOnlyCollection(Of String)({"--appdir", Dir})
     ' Startup appends to the command line that an earlier Startup of this process left, and names its
@@ -64,6 +64,9 @@ Public Class AppFixture
     T.Join()
     Dim C = Application.ControllerByName("ctl1")
     IniPorts = C.LinkPort & " " & C.CommPort & " " & C.NetIOPort
+    ' The host sets the connections that each controller needs.
+    C.MandatoryConnections = Conn.Link Or Conn.Comm Or Conn.NetIO Or Conn.PubSub
+    Application.ControllerByName("ctl2").MandatoryConnections = Conn.Link Or Conn.Comm
     ManagedThread.UnhandledException = Function(Ex)
                                          Logged.Enqueue("unhandled: " & Ex.ToString())
                                          Return True
@@ -140,8 +143,6 @@ Public Class ApplicationTests
     Assert.Empty(F.StartupBoxes)
     Assert.Equal("3200001", C1.Device.Serial)
     Assert.Equal("45100 45101 45102", F.IniPorts)
-    Assert.Equal(Conn.Link Or Conn.Comm Or Conn.NetIO Or Conn.PubSub, C1.MandatoryConnections)
-    Assert.Equal(Conn.Link Or Conn.Comm, C2.MandatoryConnections)
     Assert.Equal(Path.Combine(F.Dir, "params.txt"), C1.ParamFile)
     Assert.NotNull(C2.Program.FindParam("B0001"))
     Assert.Equal("ctl1", Application.Aliases.Name("Main"))
@@ -244,6 +245,13 @@ Public Class ApplicationTests
         C1.Disconnect()
         WaitFor(Function() C1.Connections = Conn.None, "ctl1 bits cleared")
       End Using
+      ' PubSub stays clear where no subscriber runs: this controller's program has no R parameters.
+      Dim C6 = Application.AddController("ctl6", "3200006")
+      C6.Device.IPAddress = IPAddress.Loopback
+      C6.MandatoryConnections = Conn.PubSub
+      C6.Connect()
+      Assert.False(C6.PubSubConnected)
+      Application.RemoveController(C6)
     Finally
       RemoveHandler C2.ConnStateChangedEvent, H
       C1.Disconnect()
@@ -261,6 +269,7 @@ Public Class ApplicationTests
         Dim L As New Application.AppParamList
         L.AddParamsFromList(New List(Of String) From {"@Main.B0001", "ctl2.B0001"})
         Assert.Same(C1.Program.FindParam("B0001"), L(0))
+        Assert.Throws(Of ParamList.AliasNotFoundException)(Sub() L.AddParamsFromList(New List(Of String) From {"@Nope.B0001"}))
         DirectCast(A.Program.FindParam("B0001"), IntParam).Value = New IntValue(17)
         DirectCast(B.Program.FindParam("B0001"), IntParam).Value = New IntValue(23)
 

@@ -149,6 +149,10 @@ Public Class PrisaTecTests
     CultureInfo.CurrentCulture = CultureInfo.InvariantCulture
     Try
       Dim R As New ReadParam(New Program, 42, New Unit(Dimensions.Voltage, 0), 3, "Spannung")
+      Using Unread As New ReadParamDisplay(R)
+        Assert.Equal(ReadParamError.ENOTREAD.ToString, Unread.Text)
+        Assert.Equal(Color.LightCoral, Unread.BackColor)
+      End Using
       R.Update(Date.Now, 12.5)
       Using D As New ReadParamDisplay(R)
         Assert.Equal("12.500", D.Text)
@@ -160,7 +164,7 @@ Public Class PrisaTecTests
         Assert.Equal("250.0 mV", D.Text)
         R.Invalidate(Date.Now)
         R.OnDataChanged()
-        Assert.Equal(ReadParamError.EBADDATA.ToString, D.Text)
+        Assert.Equal(ReadParamError.EFAIL.ToString, D.Text)
         Assert.Equal(Color.LightCoral, D.BackColor)
       End Using
     Finally

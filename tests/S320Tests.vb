@@ -13,15 +13,18 @@ Imports EvriVia.Util.Parameter
 
 ''' <summary>
 ''' 008 against the stand-in controller on 127.0.0.1 (ports 25000-25999: Link and display at Base,
-''' Comm Base+1, NetIO Base+2, publisher Base+3). The discovery test runs only in tests/netns.sh.
+''' Comm Base+1, NetIO Base+2, publisher Base+3; those named in Defaults keep the stand-in's default
+''' port, 54492 for netio, 54493 for publish). The discovery test runs only in tests/netns.sh.
 ''' </summary>
 Public Class S320Tests
   Private Shared ReadOnly Lo As IPAddress = IPAddress.Loopback
   Private Const Serial As String = "3200001"
 
-  Private Shared Function Standin(Base As Integer) As StandinController
-    Dim S As New StandinController({"--address", "127.0.0.1", "--port", CStr(Base), "--comm-port", CStr(Base + 1),
-                                    "--netio-port", CStr(Base + 2), "--publish-port", CStr(Base + 3), "--serial", Serial})
+  Private Shared Function Standin(Base As Integer, Optional Defaults As String = "") As StandinController
+    Dim Args As New List(Of String) From {"--address", "127.0.0.1", "--port", CStr(Base), "--comm-port", CStr(Base + 1), "--serial", Serial}
+    If Not Defaults.Contains("netio") Then Args.AddRange({"--netio-port", CStr(Base + 2)})
+    If Not Defaults.Contains("publish") Then Args.AddRange({"--publish-port", CStr(Base + 3)})
+    Dim S As New StandinController(Args.ToArray())
     S.Start()
     Return S
   End Function
@@ -111,7 +114,8 @@ Public Class S320Tests
   Public Sub InitParamsFromFileAndParamOwner()
     Dim F = Path.GetTempFileName()
     Try
-      File.WriteAllLines(F, {"A0001 class=0 type=0 unit=2 min=0 max=1000 val=101.3", "B0001 class=2 min=0 max=100 val=10", RLine42})
+      File.WriteAllLines(F, {"A0001 class=0 type=0 unit=2 min=0 max=1000 val=101.3", "B0001 class=2 min=0 max=100 val=10",
+                             "C0001 class=5 type=$20 min=0 max=2999 val=42", RLine42})
       Using P As New Program
         P.InitParams(F)
         Assert.Equal("A0001", P.GetParam("A0001").Name)
@@ -126,6 +130,10 @@ Public Class S320Tests
         Owner.Activate(Edit)
         Assert.Equal(42, CInt(DirectCast(P.GetParam("B0001").Param, IntParam)))
         Assert.False(Edit.Modified)
+        ' A class-5 parameter takes only the number of an R parameter of its dimensions.
+        Dim C = P.GetParam("C0001").Param
+        C.Value = C.Parse("R0042")
+        Assert.Throws(Of Param.ValidationFailedException)(Function() C.Parse("R0007"))
 
         File.WriteAllLines(F, {"B0002 class=2 min=0 max=100 val=1", "B0003 class=2 min=0 max=1O0 val=1", "x"})
         Dim Ex = Assert.Throws(Of Program.ParamFileException)(Sub() P.InitParams(F))
@@ -164,6 +172,15 @@ Public Class S320Tests
       P.ReadParams(L)
       Assert.Equal("read:", Take(Done))
       Assert.Equal(17, CInt(B))
+      ' A read while another runs is refused on its own; the running one completes.
+      Dim Five As New CoreParamList
+      For Each N In {"A0001", "A0002", "B0001", "B0002", "D0001"}
+        Five.Add(P.GetParam(N).Param)
+      Next
+      P.ReadParams(Five)
+      P.ReadParams(L)
+      Assert.Equal("read:Lese- oder Schreibvorgang aktiv!", Take(Done))
+      Assert.Equal("read:", Take(Done))
 
       B.Value = New IntValue(42)
       Assert.True(B.Modified)
@@ -181,10 +198,10 @@ Public Class S320Tests
 
   <Fact>
   Public Sub NetIOBitsBothWays()
-    Using S = Standin(25030), P As New Program(NewDevice(25030))
+    Using S = Standin(25030, "netio"), P As New Program(NewDevice(25030))
       Dim Inputs As New BlockingCollection(Of UInteger)
       AddHandler P.NetIOInputChanged, Sub(Src, V) Inputs.Add(V)
-      P.OpenNetIOConnection(25032)
+      P.OpenNetIOConnection()
       WaitFor(Function() P.NetIOConnectionState = Client.States.Connected, "NetIO connection")
       P.SetNetIOOutput(3, True)
       P.SetNetIOOutput(0, True)
@@ -201,7 +218,7 @@ Public Class S320Tests
 
   <Fact>
   Public Sub SubscriptionReceivesPublishedDataAndIsInvalidatedWhenDataStop()
-    Dim S = Standin(25040)
+    Dim S = Standin(25040, "publish")
     Try
       Using P As New Program(NewDevice(25040))
         P.AddParam(RLine1)
@@ -209,7 +226,7 @@ Public Class S320Tests
         Dim R1 = P.GetReadParam(1), R42 = P.GetReadParam(42)
         Dim Changed As Integer = 0
         AddHandler R42.DataChanged, Sub(R) Interlocked.Increment(Changed)
-        P.StartSubscriptions(25043)
+        P.StartSubscriptions()
         WaitFor(Function() Not R1.HasError AndAlso Not R42.HasError, "published values")
         Assert.Equal(1.5, R1.Value)
         Assert.Equal(63.0, R42.Value)
@@ -217,12 +234,31 @@ Public Class S320Tests
         Assert.True(Changed > 0)
 
         S.Dispose()
-        WaitFor(Function() R1.ErrCode = ReadParamError.EBADDATA AndAlso R42.ErrCode = ReadParamError.EBADDATA, "invalidation")
+        WaitFor(Function() R1.ErrCode = ReadParamError.EFAIL AndAlso R42.ErrCode = ReadParamError.EFAIL, "invalidation")
+        Assert.Equal(0.0, R1.Value)
         P.StopSubscriptions()
       End Using
     Finally
       S.Dispose()
     End Try
+  End Sub
+
+  <Fact>
+  Public Sub PublisherResendsUnchangedDataOnlyAfterSendTimeout()
+    Using Pub As New Publisher(25080, Lo), Sock As New Sockets.UdpClient(New IPEndPoint(Lo, 0))
+      Pub.AddDataSet(New EvriVia.S320.Publish.DataSet(1, New S320Integer(5)))
+      Dim Req As New RawData(16)
+      Call New SubscribeRequest(1, 0, 1).Write(Req)
+      Sock.Send(Req.ToArray(), CInt(Req.Length), New IPEndPoint(Lo, 25080))
+      Sock.Client.ReceiveTimeout = 3000
+      Dim From As IPEndPoint = Nothing
+      Assert.Equal(4, Sock.Receive(From).Length)
+      For I = 1 To 5
+        Pub.ForceUpdate()
+      Next
+      Thread.Sleep(300)
+      Assert.Equal(0, Sock.Available)
+    End Using
   End Sub
 
   <Fact>

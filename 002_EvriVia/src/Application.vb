@@ -38,7 +38,7 @@ Public NotInheritable Class Application
 
             Try
                 Return Application.Aliases.Name(AliasName)
-            Catch E As KeyNotFoundException
+            Catch E As System.Collections.Generic.KeyNotFoundException
                 Return Nothing
             End Try
         End Function
@@ -516,7 +516,7 @@ Public NotInheritable Class Application
             If (MandatoryConnections And S320Connections.Link) <> S320Connections.None Then Device.OpenLinkConnection(mLinkPort)
             If (MandatoryConnections And S320Connections.Comm) <> S320Connections.None Then Program.OpenCommConnection(mCommPort)
             If (MandatoryConnections And S320Connections.NetIO) <> S320Connections.None Then Program.OpenNetIOConnection(mNetIOPort)
-            If (MandatoryConnections And S320Connections.PubSub) <> S320Connections.None Then Program.StartSubscriptions() : PubSubConnected = True
+            If (MandatoryConnections And S320Connections.PubSub) <> S320Connections.None Then Program.StartSubscriptions() : PubSubConnected = Program.SubscriptionsActive
         End Sub
 
         ''' <summary>Trennen</summary>
@@ -1175,8 +1175,6 @@ Public NotInheritable Class Application
                     Val = E.AsString
                 ElseIf T Is GetType(Net.IPAddress) Then
                     Val = Net.IPAddress.Parse(E.AsString)
-                ElseIf T.IsEnum Then
-                    Val = [Enum].Parse(T, E.AsString)
                 Else
                     Throw New IniFile.FormatException("Falscher Typ für Attribut " & E.Key)
                 End If

@@ -384,15 +384,15 @@ Public Class ReadParamDisplay
 
     Public Sub New(ByVal ReadParam As EvriVia.S320.Application.ReadParam)
         MyBase.New()
-        ' A reading passed here is subscribed and its current value written to Text during
-        ' construction.
+        ' ErrorMode comes first, so that the ReadParam set below can show its error. A reading
+        ' passed here is subscribed and its current value written to Text during construction.
+        ErrorMode = False
         Me.ReadParam = ReadParam
         MyBase.AcceptsReturn = False
         MyBase.AcceptsTab = False
         MyBase.ReadOnly = True
         MyBase.TabStop = False
         MyBase.TextAlign = HorizontalAlignment.Right
-        ErrorMode = False
     End Sub
 
 #End Region

@@ -17,6 +17,9 @@ Module Program
     If EvriVia.Application.Startup(New ObjectModel.ReadOnlyCollection(Of String)(Args), EvriVia.Application.StartupOptions.None, Nothing, "ControllerExample") Then Return 1
     Dim Controllers = EvriVia.Application.Controllers
     Dim S = Controllers(0)
+    ' The host chooses the connections that Connect opens and Connected waits for.
+    S.MandatoryConnections = EvriVia.Application.S320.S320Connections.Link Or EvriVia.Application.S320.S320Connections.Comm Or
+                             EvriVia.Application.S320.S320Connections.NetIO Or EvriVia.Application.S320.S320Connections.PubSub
 
     Dim Address As String = EvriVia.Application.FindCmdLineOptWithArg("--address")
     If Address Is Nothing Then

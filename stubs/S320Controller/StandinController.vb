@@ -18,7 +18,7 @@ Public Class StandinController
   Public Address As IPAddress = IPAddress.Loopback
   Public Port As Integer = 54490
   Public CommPort As Integer = 54491
-  Public NetIOPort As Integer = 54489
+  Public NetIOPort As Integer = 54492
   Public PublishPort As Integer = EvriVia.S320.Subscribe.Subscriber.DefaultPort
   Public Serial As String = "3200001"
   Public ParamFile As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "params.txt")

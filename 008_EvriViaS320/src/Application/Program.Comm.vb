@@ -115,9 +115,9 @@ Partial Public Class Program
 	' Liefert cie Endpunkt des NetIO-Clients
 	Protected Function NetIOEndpoint(Optional ByVal Port As Integer = Nothing) As Net.IPEndPoint
 		If Not Me.mDevice Is Nothing AndAlso Me.mDevice.HasIPAddress Then
-			' Same rule as CommEndpoint, with 54489 as the default port. Unlike CommEndpoint, this
+			' Same rule as CommEndpoint, with 54492 as the default port. Unlike CommEndpoint, this
 			' function is not overridable.
-			If Port = 0 Then Port = 54489
+			If Port = 0 Then Port = 54492
 			Return New Net.IPEndPoint(Me.mDevice.IPAddress, Port)
 		End If
 		Return Nothing

@@ -179,7 +179,7 @@ Partial Public Class Program
                     Dim T As UInteger = AttributeList.AsUInteger("type")
                     Dim Rng As Range(Of integer) = New Range(Of integer)(AttributeList.AsInteger("min"), AttributeList.AsInteger("max"))
                     Dim V As Integer = AttributeList.AsInteger("val")
-                    Me.AddParam(New ConfigParam(Me, Code, Number, New RParParam(Me, aName, Rng, T, V)))
+                    Me.AddParam(New ConfigParam(Me, Code, Number, New RParParam(Me, aName, Rng, T, V) With {.AdditionalValidator = AddressOf ValidateRParParam}))
                 Case 6
                     Dim V As String = AttributeList("val")
                     Me.AddParam(New ConfigParam(Me, Code, Number, New StringParam(Me, aName, V, 0)))

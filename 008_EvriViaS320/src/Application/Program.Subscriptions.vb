@@ -79,9 +79,15 @@ Partial Public Class Program
 		End Try
 	End Sub
 
+	''' <summary>Der Subscriber läuft (StartSubscriptions mit mindestens einer Subscription)</summary>
+	Public ReadOnly Property SubscriptionsActive() As Boolean
+		Get
+			Return Me.mSubscriber.IsActive
+		End Get
+	End Property
+
 	''' <summary>Alle Subscriptions starten</summary>
-	''' <param name="Port">Port des Publishers im Controller; 0 behält den bisherigen (zuerst Subscriber.DefaultPort).</param>
-	Public Sub StartSubscriptions(Optional ByVal Port As Integer = Nothing)
+	Public Sub StartSubscriptions()
 		Try
 			Me.AcquireWriterLock()
 			' Without a device or an IP address nothing changes, including the graph list.
@@ -107,7 +113,7 @@ Partial Public Class Program
 			' An empty list stops the subscriber instead of starting it with nothing to do.
 			If L.Count > 0 Then
 				Me.mSubscriber.SubscriptionList = L
-				Me.mSubscriber.Start(Port)
+				Me.mSubscriber.Start()
 			Else
 				Me.mSubscriber.Stop()
 			End If

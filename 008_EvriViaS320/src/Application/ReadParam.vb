@@ -259,11 +259,11 @@ Namespace Application
 
         Public Function Invalidate(ByVal Timestamp As DateTime, Optional ByVal ErrorCode As ReadParamError = ReadParamError.EFAIL) As Boolean
             Dim Result As Boolean = False
-            ' Returns True only on the first change into EBADDATA. Repeated calls just refresh
+            ' Returns True only on the first change into ErrorCode. Repeated calls just refresh
             ' LastUpdate.
-            If mErrCode <> ReadParamError.EBADDATA Then
-                mErrCode = ReadParamError.EBADDATA
-                DirectCast(mParam.Value, FloatValue).Value = 0
+            If mErrCode <> ErrorCode Then
+                mErrCode = ErrorCode
+                mParam.Value = New FloatValue(0)
                 Result = True
             End If
             mLastUpdate = Timestamp

@@ -50,6 +50,7 @@ Class Subscription
         Try
             Sock.SendTo(Data.getBuffer, Data.Length, SocketFlags.None, Me.EndPoint)
             Me.HashValue = Hash
+            Me.LastDataSent = Date.UtcNow
         Catch E As SocketException
 
         End Try

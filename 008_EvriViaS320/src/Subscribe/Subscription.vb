@@ -107,7 +107,6 @@ Public Class Subscriber
   Private mLock As New Object
   Private mList As New SubscriptionList
   Private mThread As System.Threading.Thread
-  Private mPort As Integer = DefaultPort
 
   Public ReadOnly Property IsActive() As Boolean
     Get
@@ -126,10 +125,8 @@ Public Class Subscriber
     End Set
   End Property
 
-  ''' <summary>Port 0 keeps the port set before (at first DefaultPort).</summary>
-  Public Sub Start(Optional ByVal Port As Integer = 0)
+  Public Sub Start()
     SyncLock mLock
-      If Port <> 0 Then mPort = Port
       If mThread IsNot Nothing Then Exit Sub
       For Each S As Subscription In mList
         S.Restart()
@@ -151,16 +148,14 @@ Public Class Subscriber
     Dim Buf(65535) As Byte
     Do
       Dim L As List(Of Subscription)
-      Dim Port As Integer
       SyncLock mLock
         If mThread IsNot Me_ Then Exit Do
         L = mList.ToList()
-        Port = mPort
       End SyncLock
       Dim D As Controller.Device = mProgram.Device
       If DateTime.UtcNow >= NextRequest AndAlso D IsNot Nothing AndAlso D.HasIPAddress Then
         For Each S As Subscription In L
-          S.SendRequest(New IPEndPoint(D.IPAddress, Port))
+          S.SendRequest(New IPEndPoint(D.IPAddress, DefaultPort))
         Next
         NextRequest = DateTime.UtcNow + RenewInterval
       End If

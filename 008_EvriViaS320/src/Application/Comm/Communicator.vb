@@ -326,7 +326,7 @@ Public Class Communicator
 
   ''' <summary>
   ''' Each *Done helper reports to the program, removes the comm handlers and returns to Idle. That
-  ''' is why every handler adds the handlers before it can end early.
+  ''' is why every handler adds the handlers before it can end through one of them.
   ''' </summary>
   Private Sub InitDone(Optional ByVal ErrorMsg As String = Nothing)
     mProgram.OnInitParamsComplete(ErrorMsg)
@@ -553,12 +553,14 @@ Public Class Communicator
 #Region " Message-Handling & Callbacks "
 
   Private Sub HandleInitParamMsg(ByVal M As Communicator.InitParamMsg)
-    ' The handlers are added before the state check, because every *Done helper removes them.
-    AddCommHandlers()
+    ' A call while another operation runs gets its own completion with this message, and the
+    ' running operation goes on. Otherwise the handlers are added first, because every *Done
+    ' helper removes them.
     If mState <> States.Idle Then
-      InitDone("Lese- oder Schreibvorgang aktiv!")
+      mProgram.OnInitParamsComplete("Lese- oder Schreibvorgang aktiv!")
       Return
     End If
+    AddCommHandlers()
     mState = States.Initializing
     If mCommConnection.State <> Client.States.Connected Then
       InitDone("Keine Comm-Verbindung!")
@@ -570,11 +572,11 @@ Public Class Communicator
   End Sub
 
   Private Sub HandleReadParamMsg(ByVal M As Communicator.ReadParamMsg)
-    AddCommHandlers()
     If mState <> States.Idle Then
-      ReadDone("Lese- oder Schreibvorgang aktiv!")
+      mProgram.OnReadParamsComplete("Lese- oder Schreibvorgang aktiv!")
       Return
     End If
+    AddCommHandlers()
     mState = States.Reading
     mReadWriteList.Clear()
     For Each Param As Param In M.List
@@ -596,11 +598,11 @@ Public Class Communicator
   End Sub
 
   Private Sub HandleDumpParamMsg(ByVal M As Communicator.DumpParamMsg)
-    AddCommHandlers()
     If mState <> States.Idle Then
-      DumpDone("Lese- oder Schreibvorgang aktiv!")
+      mProgram.OnDumpParamsComplete("Lese- oder Schreibvorgang aktiv!")
       Return
     End If
+    AddCommHandlers()
     mState = States.Dumping
     mDumpFile = M.Output
     If mCommConnection.State <> Client.States.Connected Then
@@ -611,14 +613,14 @@ Public Class Communicator
   End Sub
 
   Private Sub HandleWriteModifiedMsg(ByVal M As Communicator.WriteModifiedMsg)
+    If mState <> States.Idle Then
+      mProgram.OnWriteModifiedComplete("Lese- oder Schreibvorgang aktiv!")
+      Return
+    End If
     ' The lock is taken before anything else, because every path below ends in WriteDone, which
     ' releases it. The value -1 waits with no timeout.
     mProgram.AcquireReaderLock(-1)
     AddCommHandlers()
-    If mState <> States.Idle Then
-      WriteDone("Lese- oder Schreibvorgang aktiv!")
-      Return
-    End If
     mState = States.Writing
 
     mActivationMethod = M.ActivationMethod
@@ -648,11 +650,11 @@ Public Class Communicator
   End Sub
 
   Private Sub HandleRequestMsg(ByVal M As Communicator.RequestMsg)
-    AddCommHandlers()
     If mState <> States.Idle Then
-      RequestDone("Lese- oder Schreibvorgang aktiv!")
+      mProgram.OnRequestDone(New Program.RequestDoneData(Nothing, "Lese- oder Schreibvorgang aktiv!", M.RequestData))
       Return
     End If
+    AddCommHandlers()
     mState = States.Requesting
     mLineCount = M.LineCount
     ' mLines stays Nothing when no line count is given, so RequestDoneData then carries Nothing.
