@@ -1,4 +1,5 @@
 Imports System.Collections.Concurrent
+Imports System.Globalization
 Imports System.Net
 Imports System.Threading
 Imports EvriVia.Network.ManagedTcp
@@ -151,49 +152,64 @@ Public Class S320Tests
 
   <Fact>
   Public Sub CommunicatorReadsDumpsAndWrites()
-    Using S = Standin(25020), P As New Program(NewDevice(25020))
-      Dim Done As New BlockingCollection(Of String)
-      AddHandler P.InitParamsComplete, Sub(Src, Err) Done.Add("init:" & Err)
-      AddHandler P.ReadParamsComplete, Sub(Src, Err) Done.Add("read:" & Err)
-      AddHandler P.DumpParamsComplete, Sub(Src, Err) Done.Add("dump:" & Err)
-      AddHandler P.WriteModifiedComplete, Sub(Src, Err) Done.Add("write:" & Err)
-      P.InitParams()
-      Assert.Equal("init:Keine Comm-Verbindung!", Take(Done))
-      P.OpenCommConnection(25021)
-      WaitFor(Function() P.CommConnectionState = Client.States.Connected, "Comm connection")
+    ' The Comm thread takes its culture when the Program starts it.
+    Dim Culture = CultureInfo.CurrentCulture
+    CultureInfo.CurrentCulture = New CultureInfo("de-DE")
+    CultureInfo.DefaultThreadCurrentCulture = CultureInfo.CurrentCulture
+    Try
+      Using S = Standin(25020), P As New Program(NewDevice(25020))
+        Dim Done As New BlockingCollection(Of String)
+        AddHandler P.InitParamsComplete, Sub(Src, Err) Done.Add("init:" & Err)
+        AddHandler P.ReadParamsComplete, Sub(Src, Err) Done.Add("read:" & Err)
+        AddHandler P.DumpParamsComplete, Sub(Src, Err) Done.Add("dump:" & Err)
+        AddHandler P.WriteModifiedComplete, Sub(Src, Err) Done.Add("write:" & Err)
+        P.InitParams()
+        Assert.Equal("init:Keine Comm-Verbindung!", Take(Done))
+        P.OpenCommConnection(25021)
+        WaitFor(Function() P.CommConnectionState = Client.States.Connected, "Comm connection")
 
-      P.InitParams()
-      Assert.Equal("init:", Take(Done))
-      Dim B = DirectCast(P.GetParam("B0001").Param, IntParam)
-      Dim Dev = DirectCast(S.Program.FindParam("B0001"), IntParam)
-      Dev.Value = New IntValue(17)
-      Dim L As New CoreParamList
-      L.Add(B)
-      P.ReadParams(L)
-      Assert.Equal("read:", Take(Done))
-      Assert.Equal(17, CInt(B))
-      ' A read while another runs is refused on its own; the running one completes.
-      Dim Five As New CoreParamList
-      For Each N In {"A0001", "A0002", "B0001", "B0002", "D0001"}
-        Five.Add(P.GetParam(N).Param)
-      Next
-      P.ReadParams(Five)
-      P.ReadParams(L)
-      Assert.Equal("read:Lese- oder Schreibvorgang aktiv!", Take(Done))
-      Assert.Equal("read:", Take(Done))
+        P.InitParams()
+        Assert.Equal("init:", Take(Done))
+        Dim B = DirectCast(P.GetParam("B0001").Param, IntParam)
+        Dim Dev = DirectCast(S.Program.FindParam("B0001"), IntParam)
+        Dev.Value = New IntValue(17)
+        Dim L As New CoreParamList
+        L.Add(B)
+        P.ReadParams(L)
+        Assert.Equal("read:", Take(Done))
+        Assert.Equal(17, CInt(B))
+        ' A read while another runs is refused on its own; the running one completes.
+        Dim Five As New CoreParamList
+        For Each N In {"A0001", "A0002", "B0001", "B0002", "D0001"}
+          Five.Add(P.GetParam(N).Param)
+        Next
+        P.ReadParams(Five)
+        P.ReadParams(L)
+        Assert.Equal("read:Lese- oder Schreibvorgang aktiv!", Take(Done))
+        Assert.Equal("read:", Take(Done))
 
-      B.Value = New IntValue(42)
-      Assert.True(B.Modified)
-      P.WriteModifiedParams(Comm.Communicator.ActivationMethod.Save)
-      Assert.Equal("write:", Take(Done))
-      Assert.False(B.Modified)
-      Assert.Equal(42, CInt(Dev))
+        B.Value = New IntValue(42)
+        Assert.True(B.Modified)
+        P.WriteModifiedParams(Comm.Communicator.ActivationMethod.Save)
+        Assert.Equal("write:", Take(Done))
+        Assert.False(B.Modified)
+        Assert.Equal(42, CInt(Dev))
+        ' Under de-DE a float still reaches the device with a decimal point.
+        Dim A = DirectCast(P.GetParam("A0001").Param, FloatParam)
+        A.Value = New FloatValue(250.5)
+        P.WriteModifiedParams(Comm.Communicator.ActivationMethod.Save)
+        Assert.Equal("write:", Take(Done))
+        Assert.Equal(250.5, CDbl(DirectCast(S.Program.FindParam("A0001"), FloatParam)))
 
-      Dim W As New StringWriter
-      P.DumpParams(W)
-      Assert.Equal("dump:", Take(Done))
-      Assert.Contains("B0001 class=2 min=0 max=100 val=42", W.ToString())
-    End Using
+        Dim W As New StringWriter
+        P.DumpParams(W)
+        Assert.Equal("dump:", Take(Done))
+        Assert.Contains("B0001 class=2 min=0 max=100 val=42", W.ToString())
+      End Using
+    Finally
+      CultureInfo.CurrentCulture = Culture
+      CultureInfo.DefaultThreadCurrentCulture = Nothing
+    End Try
   End Sub
 
   <Fact>
@@ -233,8 +249,11 @@ Public Class S320Tests
         Assert.Equal("Temp", R42.Text)
         Assert.True(Changed > 0)
 
+        Dim FailSeen As Boolean = False
+        AddHandler R42.DataChanged, Sub(R) If R.ErrCode = ReadParamError.EFAIL Then FailSeen = True
         S.Dispose()
         WaitFor(Function() R1.ErrCode = ReadParamError.EFAIL AndAlso R42.ErrCode = ReadParamError.EFAIL, "invalidation")
+        WaitFor(Function() FailSeen, "DataChanged with EFAIL")
         Assert.Equal(0.0, R1.Value)
         P.StopSubscriptions()
       End Using

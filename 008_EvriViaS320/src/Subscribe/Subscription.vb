@@ -41,8 +41,9 @@ Public MustInherit Class Subscription
     RaiseDataChanged()
   End Sub
 
+  ''' <summary>Invalidation is a data change: it goes through the overridable OnDataChanged.</summary>
   Protected Overridable Sub OnDataInvalidate()
-    RaiseDataChanged()
+    OnDataChanged()
   End Sub
 
   Protected Sub RaiseDataChanged()

@@ -628,9 +628,9 @@ Public Class Communicator
     mReadWriteList.Clear()
     For Each Config As ConfigParam In mProgram.ConfigParamList
       Dim Param As Param = Config.Param
-      ' Only modified parameters are sent. The values are rendered with Param.Value.ToString.
+      ' Only modified parameters are sent, in the invariant culture that the replies are read in.
       If Param.Modified Then
-        mReadWriteList.Add(New ParamData(Param, Param.Name & "=" & Param.Value.ToString))
+        mReadWriteList.Add(New ParamData(Param, Param.Name & "=" & Param.Value.ToString(Nothing, CultureInfo.InvariantCulture)))
       End If
     Next
     mSendIndex = 0
