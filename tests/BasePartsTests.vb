@@ -192,6 +192,7 @@ Public Class ScientificTests
     P.Number = 4
     Assert.Equal("bar", P.Name)
     Assert.Equal(100000.0, P.ToSI(1), 6)
+    Assert.Equal(Unit.Parse("MassFlow:PPS").ToSI(1), Unit.Parse("MassFlow:PPH").ToSI(3600), 4)
     Assert.Throws(Of ArgumentOutOfRangeException)(Sub() P.Number = 999)
     Assert.Throws(Of FormatException)(Sub() Unit.Parse("Nonsense:x"))
     Assert.Throws(Of ArgumentOutOfRangeException)(Function() New Scaler(0, 1))

@@ -34,6 +34,11 @@ Public Class NetworkTests
       Assert.Equal("app:disk full", M.Msg)
       Assert.Equal(Severity.Error, M.Severity.Value)
       Assert.Equal(Facility.Local0, M.Facility.Value)
+      ' A message sent with a time of its own carries that time.
+      Using Direct As New Syslog.Client(New IPEndPoint(Lo, 15001), New Facility(Facility.User), "app")
+        Direct.Send(New Date(2026, 3, 5, 9, 3, 7), New Severity(Severity.Error), "stamped")
+      End Using
+      Assert.Equal("Mar  5 09:03:07", [Next](Got).Timestamp.ToString)
     End Using
   End Sub
 
@@ -66,6 +71,7 @@ Public Class NetworkTests
     Assert.Equal(Sent.ToString, M.ToString)
     Assert.Equal("plc7", M.Hostname)
     Assert.Equal("T:x y", Syslog.Server.Parse(Nothing, "<154>Mar  5 09:03:07 T:x y").Msg)
+    Assert.Equal("Clock", Syslog.Server.Parse(Nothing, "<122>Mar  5 09:03:07 T:x y").Facility.ToString)
   End Sub
 
   <Fact>

@@ -71,6 +71,12 @@ Public Class PrisaTecTests
       D.Size = New Size(600, 300)
       D.Draw()
       Assert.Equal(Color.Red.ToArgb, Pixel(D, CS, 5, 5))
+      ' Moved to another diagram, the graph is no longer drawn here.
+      Using Other As New Dia.Diagram
+        Other.AddGraph(G)
+        D.Draw()
+        Assert.NotEqual(Color.Red.ToArgb, Pixel(D, CS, 5, 5))
+      End Using
     End Using
   End Sub
 
@@ -100,6 +106,14 @@ Public Class PrisaTecTests
       L.On = False
       Dim OffPx = Snapshot(L).GetPixel(20, 20)
       Assert.True(OffPx.R < RedPx.R - 30, OffPx.ToString)
+      ' A LED that stops flashing is redrawn, whatever the phase of the blink.
+      L.On = True
+      L.Flash = True
+      L.CreateControl()
+      Dim Redrawn As Boolean = False
+      AddHandler L.Invalidated, Sub(S, E) Redrawn = True
+      L.Flash = False
+      Assert.True(Redrawn)
     End Using
   End Sub
 
@@ -120,6 +134,13 @@ Public Class PrisaTecTests
         Assert.Equal(0.00123, T.ValueInSI, 9)
         T.ShowValue = False
         Assert.Equal("", T.Text)
+      End Using
+      ' Numbers take the number separator, whatever the currency one is.
+      Dim Money = CType(CultureInfo.InvariantCulture.Clone(), CultureInfo)
+      Money.NumberFormat.CurrencyDecimalSeparator = ","
+      CultureInfo.CurrentCulture = Money
+      Using T As New FloatTextBox With {.Value = 1.234}
+        Assert.Equal("1.23", T.Text)
       End Using
     Finally
       CultureInfo.CurrentCulture = Culture
@@ -234,6 +255,7 @@ Public Class PrisaTecTests
       F.Show()
       Dim Input As Control = Child(W, "InputLine")
       Assert.False(Input.Enabled)
+      Assert.Throws(Of ArgumentOutOfRangeException)(Sub() W.BufferedLines = 1)
       P.OpenCommConnection(35001)
       WaitFor(Function() Input.Enabled, "the connected state")
       Input.Text = "B0001"

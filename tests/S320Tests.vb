@@ -94,6 +94,34 @@ Public Class S320Tests
   End Sub
 
   <Fact>
+  Public Sub LinkReadsOnAfterAFaultyMessage()
+    Dim L As New Sockets.TcpListener(Lo, 25090)
+    L.Start()
+    Try
+      Using D = NewDevice(25090)
+        Dim Usr As New BlockingCollection(Of String)
+        AddHandler D.LinkConnection.UserMsg, Sub(Src, Data) Usr.Add(Data.Message)
+        D.OpenLinkConnection()
+        Using Peer = L.AcceptTcpClient()
+          ' A SendString too short for its facility, and a good one right behind it.
+          Dim Bad As New Msg(MsgCode.SendString), Good As New Msg(MsgCode.SendString)
+          Bad.WriteU8(1)
+          Bad.Complete()
+          Good.WriteU32(SendStringFacility.User)
+          Good.WriteString("hallo")
+          Good.WriteU8(0)
+          Good.Complete()
+          Dim Both = Bad.ToArray().Concat(Good.ToArray()).ToArray()
+          Peer.GetStream().Write(Both, 0, Both.Length)
+          Assert.Equal("hallo", Take(Usr))
+        End Using
+      End Using
+    Finally
+      L.Stop()
+    End Try
+  End Sub
+
+  <Fact>
   Public Sub GraphValuesReachReadParam()
     Using S = Standin(25010), D = NewDevice(25010), P As New Program(D)
       Assert.True(P.AddParam(RLine1.Replace("ds=0", "ds=-1")))
@@ -165,6 +193,12 @@ Public Class S320Tests
         AddHandler P.WriteModifiedComplete, Sub(Src, Err) Done.Add("write:" & Err)
         P.InitParams()
         Assert.Equal("init:Keine Comm-Verbindung!", Take(Done))
+        Dim Requests As New BlockingCollection(Of Program.RequestDoneData)
+        AddHandler P.RequestDoneEvent, Sub(Src, Data) Requests.Add(Data)
+        P.SendRequest("SAVE", "mine")
+        Dim Refused = Take(Requests)
+        Assert.Equal("Keine Comm-Verbindung!", Refused.ErrorMsg)
+        Assert.Equal("mine", Refused.UserData)
         P.OpenCommConnection(25021)
         WaitFor(Function() P.CommConnectionState = Client.States.Connected, "Comm connection")
 
@@ -256,6 +290,9 @@ Public Class S320Tests
         WaitFor(Function() FailSeen, "DataChanged with EFAIL")
         Assert.Equal(0.0, R1.Value)
         P.StopSubscriptions()
+        Dim Record As New S320ReadParam With {.Val = 1.5F, .Digits = 1, .Desc = "Pressure"}
+        Assert.True(R1.Update(Date.UtcNow, Record))
+        Assert.False(R1.Update(Date.UtcNow, Record))
       End Using
     Finally
       S.Dispose()
@@ -333,6 +370,17 @@ Public Class S320Tests
     Assert.True(D.DiscoveredSPXRunning)
   End Sub
 
+  ' Only in a network namespace that has no interface but its loopback (tests/run.sh).
+  <Fact, Trait("Category", "NoInterface")>
+  Public Sub DiscoveryWithoutAnInterfaceEndsAtOnce()
+    Dim Disc As New Discoverer
+    Dim Done As New ManualResetEvent(False)
+    AddHandler Disc.DiscoveryDone, Sub(Src) Done.Set()
+    Disc.BeginDiscovery()
+    Assert.True(Done.WaitOne(2000), "DiscoveryDone")
+    Assert.False(Disc.IsDiscovering())
+  End Sub
+
 #End Region
 
 #Region "Rules: Link framing and data types"
@@ -403,6 +451,9 @@ Public Class S320Tests
     Assert.False(New S320Boolean(True).Equals(New S320Boolean(False)))
     Assert.False(New S320String("a", 5).Equals(New S320CString("a", 5)))
     Assert.True(New S320Integer(7).Equals(New S320Integer(7)))
+    Dim Empty As S320CString = ""
+    Assert.Equal(2, Empty.RawSize)
+    Assert.Throws(Of ArgumentOutOfRangeException)(Function() New S320String("abcdef", 5))
   End Sub
 
 #End Region

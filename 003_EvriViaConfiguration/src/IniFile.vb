@@ -155,9 +155,9 @@ Public Class IniFile
 
     Public ReadOnly Property IsQuoted() As Boolean
       Get
-        ' Quotes count only when the value both begins and ends with one. Inner quotes are left as
-        ' they are.
-        Return mVal.StartsWith("""") AndAlso mVal.EndsWith("""")
+        ' Quotes count only when the value both begins and ends with one, so a lone quote does not.
+        ' Inner quotes are left as they are.
+        Return mVal.Length >= 2 AndAlso mVal.StartsWith("""") AndAlso mVal.EndsWith("""")
       End Get
     End Property
     Public ReadOnly Property IsInteger() As Boolean

@@ -8,6 +8,9 @@ Partial Class MessageBox
       If disposing AndAlso components IsNot Nothing Then
         components.Dispose()
       End If
+      If disposing AndAlso PictureBox.Image IsNot Nothing Then
+        PictureBox.Image.Dispose()
+      End If
     Finally
       MyBase.Dispose(disposing)
     End Try

@@ -215,7 +215,7 @@ Public Class MessageBox
     If Not Icon Is Nothing Then
       With PictureBox
         .Image = Icon.ToBitmap()
-        .Width = .Image.Width + .Padding.Vertical + 6
+        .Width = .Image.Width + .Padding.Horizontal + 6
       End With
       Me.Icon = Icon
     Else

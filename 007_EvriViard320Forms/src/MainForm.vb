@@ -137,6 +137,8 @@ Public Class MainForm
       mS320Addr = AddrDlg.NameComboBox.Text
       AddrDlg.Dispose()
       Connect()
+    Else
+      AddrDlg.Dispose()
     End If
   End Sub
 

@@ -285,7 +285,7 @@ Friend Class AlphaNumericDigit
     ''' </summary>
     Private mCode As Integer = -1
 
-    <DefaultValue(0)> _
+    <DefaultValue(32)> _
     Public Overrides Property Code() As Integer
         Get
             Return mCode

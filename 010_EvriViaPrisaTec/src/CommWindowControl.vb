@@ -37,8 +37,9 @@ Public Class CommWindowControl
             Return mProgram
         End Get
         Set(ByVal value As Program)
-            ' Returning on the same instance keeps the handlers from being attached twice.
-            If value Is mProgram Then Exit Property
+            ' Returning on the same instance keeps the handlers from being attached twice. Nothing
+            ' goes on, so that a control made without a Program shows Error.
+            If value Is mProgram AndAlso value IsNot Nothing Then Exit Property
             ' Detach from the old Program first so its events no longer reach this panel.
             If mProgram IsNot Nothing Then
                 RemoveHandler mProgram.CommDataReceived, AddressOf CommDataReceived

@@ -152,7 +152,7 @@ Public Class FloatTextBox
       ' The number is not converted, so changing the unit changes ValueInSI.
       mUnit = value
       If mUnitLabel IsNot Nothing Then _
-        mUnitLabel.Text = mUnit.Name
+        mUnitLabel.Text = If(mUnit Is Nothing, "", mUnit.Name)
     End Set
   End Property
 
@@ -166,7 +166,7 @@ Public Class FloatTextBox
     Set(ByVal value As Label)
       mUnitLabel = value
       If mUnitLabel IsNot Nothing Then _
-        mUnitLabel.Text = mUnit.Name
+        mUnitLabel.Text = If(mUnit Is Nothing, "", mUnit.Name)
     End Set
   End Property
 #End Region ' Properties »
@@ -260,7 +260,7 @@ Public Class FloatTextBox
     If mDigits > 0 Then
       ' Escaped because the separator may be a regex metacharacter such as ".". It is read from
       ' the current culture only when the pattern is built.
-      sb.Append(Regex.Escape(System.Globalization.NumberFormatInfo.CurrentInfo.CurrencyDecimalSeparator))
+      sb.Append(Regex.Escape(System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator))
       sb.Append("?\d{0,")
       sb.Append(mDigits.ToString())
       sb.Append("}")

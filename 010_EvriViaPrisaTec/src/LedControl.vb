@@ -130,6 +130,9 @@ Public Class LedControl
             Else
                 RemoveFlash(Me)
             End If
+
+            ' A LED that stops flashing in the dark phase is lit again.
+            Invalidate()
         End Set
     End Property
 
@@ -263,23 +266,25 @@ Public Class LedControl
     ''' <param name="Sender">Der Sender (nicht relvant)</param>
     ''' <param name="E">E (nicht relevant)</param>
     Private Shared Sub HandleTimerEvent(ByVal Sender As Object, ByVal E As EventArgs)
+        Dim Leds As LedControl()
         SyncLock (mLock)
             ' Flip the shared phase before any redraw, because Paint reads mFlashingLedOn and
             ' every flashing LED must show the same phase on this tick.
             mFlashingLedOn = Not mFlashingLedOn
-
-            ' Die LEDs updaten
-            For Each Led As LedControl In mFlashingLeds
-                ' Muss invoked werden
-                If Led.InvokeRequired Then
-                    ' Invoke waits until the redraw has run on the control's own thread, so the
-                    ' list is not changed by AddFlash or RemoveFlash while it is being walked.
-                    Led.Invoke(New Action(Of LedControl)(AddressOf UpdateBlinkingLed), Led)
-                Else               ' Einfach so....
-                    UpdateBlinkingLed(Led)
-                End If
-            Next
+            Leds = mFlashingLeds.ToArray()
         End SyncLock
+
+        ' Die LEDs updaten. A copy of the list is walked outside the lock, so a LED whose thread
+        ' waits in AddFlash or RemoveFlash does not block its own Invoke.
+        For Each Led As LedControl In Leds
+            ' Muss invoked werden
+            If Led.InvokeRequired Then
+                ' Invoke waits until the redraw has run on the control's own thread.
+                Led.Invoke(New Action(Of LedControl)(AddressOf UpdateBlinkingLed), Led)
+            Else               ' Einfach so....
+                UpdateBlinkingLed(Led)
+            End If
+        Next
     End Sub 'HandleTimerEvent
 
 

@@ -114,6 +114,7 @@ Public Class VerticalLabel
 
         ' Draw String.
         e.Graphics.DrawString(mLabelText, Me.Font, mSolidBrush, mLeft, mTop)
+        mSolidBrush.Dispose()
     End Sub 'OnPaint()
 
     ' Must Invalidate the Control on resize to refresh and not duplicate strings when larger

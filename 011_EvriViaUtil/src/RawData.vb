@@ -81,7 +81,8 @@ Public Class RawData
     ''' </summary>
     Public Function ReadString(ByVal Len As Integer) As String
         ' GetChars reads the underlying array and does not move the stream, so Skip advances
-        ' the cursor separately. Bytes above 127 decode as '?'.
+        ' the cursor separately, and the end of data is checked here. Bytes above 127 decode as '?'.
+        If Position + Len > Length Then Throw New EndOfStreamException("Reading beyond end of data")
         Dim ret As String = New String(System.Text.Encoding.ASCII.GetChars(GetBuffer(), Position, Len))
 
         Skip(Len)

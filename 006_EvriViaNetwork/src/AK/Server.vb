@@ -287,9 +287,10 @@ Namespace AK
                                     M.Sock.RemoteEndPoint.ToString)
                 Try
                     M.Sock.Shutdown(SocketShutdown.Both)
-                    M.Sock.Close()
                 Catch e As SocketException
                     Log.WriteError(Me, "Fehler beim Schliessen des Sockets: " & e.Message)
+                Finally
+                    M.Sock.Close()
                 End Try
             End If
         End Sub

@@ -20,6 +20,7 @@ Public Class Facility
     ' Ntp: NTP-Subsystem 
     ' LogAudit: Überwachungs-Logfile
     ' LogAlert: Überwachungs-Logfile
+    ' Clock: Uhr-Daemon
     ' Local0..7: Reserviert für die dienstwesenspezifische Verwendung
 
     Public Const Kernel As Integer = 0
@@ -37,9 +38,7 @@ Public Class Facility
     Public Const Ntp As Integer = 12
     Public Const LogAudit As Integer = 13
     Public Const LogAlert As Integer = 14
-    ''' <summary>
-    ''' Value 15 has no constant; Local0 starts at 16.
-    ''' </summary>
+    Public Const Clock As Integer = 15
     Public Const Local0 As Integer = 16
     Public Const Local1 As Integer = 17
     Public Const Local2 As Integer = 18
@@ -82,8 +81,7 @@ Public Class Facility
     ''' <returns>Liefert True zurück, wenn der Wertebereich zulässig ist, ansonsten False.</returns>
     ''' <remarks></remarks>
     Public Shared Function InRange(ByVal Value As Integer) As Boolean
-        ' Only the bounds are tested, so 15 counts as in range although Name has no case for it
-        ' and throws.
+        ' Only the bounds are tested; every value between them has a name.
         If Value < Kernel OrElse Value > Local7 Then Return False
 
         Return True
@@ -99,8 +97,7 @@ Public Class Facility
     ''' gültigen Wertebereich, so wird die Ausnahme ArgumentOutOfRangeException geworfen.</remarks>
     Public Shared Function Name(ByVal Value As Integer) As String
 
-        ' Each case returns the constant's own name. The Else branch throws for anything else,
-        ' including 15.
+        ' Each case returns the constant's own name. The Else branch throws for anything else.
         Select Case Value
             Case Kernel
                 Return "Kernel"
@@ -132,6 +129,8 @@ Public Class Facility
                 Return "LogAudit"
             Case LogAlert
                 Return "LogAlert"
+            Case Clock
+                Return "Clock"
             Case Local0
                 Return "Local0"
             Case Local1
@@ -160,7 +159,6 @@ Public Class Facility
     ''' <returns>Eine Stringrepräsentation der aktuellen Instanz.</returns>
     ''' <remarks></remarks>
     Public Overrides Function ToString() As String
-        ' Throws for a stored 15, because Name has no case for it.
         Return Name(mValue)
     End Function
 

@@ -65,6 +65,8 @@ Partial Public Class Program
         ' Error code 0 means no error, so nothing is invalidated.
         If ErrorCode = 0 Then Exit Sub
         Log.WriteError(Me, "GraphMsgError: " & Link.MsgError.ToString(ErrorCode))
+        ' Without a list there is nothing to invalidate.
+        If Me.mGraphParamList Is Nothing Then Exit Sub
         ' Wenn die Angefordete R-Param-Liste ungültig ist, dann den Status aller R-Params ungültig setzen.
         Dim Time As DateTime = DateTime.UtcNow
         Try

@@ -132,8 +132,11 @@ Partial Public Class Program
             Log.WriteError(Me, Msg)
             Throw New ParamFileException(Msg)
         End Try
-        Me.InitParams(SR)
-        SR.Dispose()
+        Try
+            Me.InitParams(SR)
+        Finally
+            SR.Dispose()
+        End Try
 
     End Sub
 

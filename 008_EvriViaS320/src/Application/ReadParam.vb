@@ -201,7 +201,7 @@ Namespace Application
         ''' <param name="P">New parameter data</param>
         ''' <returns>True if any of the R-Parameter data changed, False otherwise.</returns>
         Public Overridable Function Update(ByVal Timestamp As DateTime, ByVal P As S320ReadParam) As Boolean
-            Dim Result As Boolean = True
+            Dim Result As Boolean = False
             ' A valid record adopts the device error code. The value is kept only under EOK and is
             ' zeroed otherwise.
             If P.IsValid Then
@@ -211,8 +211,8 @@ Namespace Application
                     Result = True
                 End If
                 If mErrCode = ReadParamError.EOK Then
+                    If mParam <> P.Val Then Result = True
                     mParam.Value = New FloatValue(P.Val)
-                    Result = True
                 Else
                     mParam.Value = New FloatValue(0)
                 End If

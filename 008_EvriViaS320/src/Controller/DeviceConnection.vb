@@ -98,6 +98,11 @@ Public MustInherit Class DeviceConnection
 				End Try
 				Sock = Nothing
 			End If
+			' The args objects go with the socket; disposing them again does nothing.
+			ConnectEventArgs.Dispose()
+			DisconnectEventArgs.Dispose()
+			SendEventArgs.Dispose()
+			ReceiveEventArgs.Dispose()
 			' Set even when there was no socket, so later calls do nothing.
 			mIsDisposed = True
 		End Sub

@@ -111,8 +111,8 @@ Public Class Discoverer
 	''' </summary>
 	''' -----------------------------------------------------------------------------
 	Public Sub BeginDiscovery()
-		' Interfaces are enumerated outside the lock. With none found, no worker is queued, the
-		' run stays active, and DiscoveryDone is not raised until CancelDiscovery.
+		' Interfaces are enumerated outside the lock. With none found, no worker is queued and the
+		' run ends at once with DiscoveryDone.
 		Dim Interfaces As IPAddressCollection = GetAllLocalIPs()
 		Dim NetIF As IPAddress
 
@@ -132,7 +132,9 @@ Public Class Discoverer
 				ThreadPool.QueueUserWorkItem(AddressOf DiscoverThread, New ThreadControl(Me, NetIF, mId))
 				mWorkers += 1
 			Next
+			If mWorkers = 0 Then mDiscovering = False
 		End SyncLock
+		If Interfaces.Count = 0 Then RaiseEvent DiscoveryDone(Me)
 	End Sub
 
 	''' -----------------------------------------------------------------------------
@@ -238,11 +240,12 @@ Public Class Discoverer
 	''' -----------------------------------------------------------------------------
 	Private Shared Sub DiscoverThread(ByVal State As Object)
 		Dim Ctrl As ThreadControl = CType(State, ThreadControl)
+		Dim Sock As Socket = Nothing
 
 		Try
 			Log.WriteInfo(Ctrl.Owner, "DiscoverThread: Start IF=" & Ctrl.NetIF.ToString())
 
-			Dim Sock As New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
+			Sock = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
 
 			Sock.EnableBroadcast = True
 			' Each ReceiveFrom waits up to 500 ms and every reply restarts the wait, so a worker
@@ -292,7 +295,9 @@ Public Class Discoverer
 				End If
 			End While
 		Finally
-			' Placed in Finally so every worker reports completion, even after an exception.
+			' Placed in Finally so every worker closes its socket and reports completion, even after
+			' an exception.
+			If Sock IsNot Nothing Then Sock.Close()
 			Ctrl.Owner.DiscoverThreadDone(Ctrl)
 			Log.WriteInfo(Ctrl.Owner, "DiscoverThread: Ende IF=" & Ctrl.NetIF.ToString())
 		End Try

@@ -133,9 +133,9 @@ Public Class S320CString : Inherits S320Data
   End Operator
 
   Public Shared Widening Operator CType(ByVal Val As String) As S320CString
-    ' Size is the length plus one. The empty string gives Size 1 and longer than 254 characters
-    ' gives more than 255, and the constructor rejects both.
-    Return New S320CString(Val, Val.Length + 1)
+    ' Size is the length plus one, at least 2. Longer than 254 characters gives more than 255, and
+    ' the constructor rejects that.
+    Return New S320CString(Val, Math.Max(2, Val.Length + 1))
   End Operator
 
   Public Sub New(ByVal Val As String, Optional ByVal Size As Integer = 255)
@@ -240,7 +240,8 @@ Public Class S320String : Inherits S320Data
       Throw New ArgumentException("Invalid string size")
     End If
     mMaxLen = MaxLen
-    mVal = Val
+    ' Through the property, so a text longer than MaxLen is rejected here too.
+    Value = Val
   End Sub
 
   Public Sub New(ByVal MaxLen As Integer)

@@ -99,6 +99,7 @@ Public Class Publisher : Inherits MPThread
 
                 Dim Offs As Integer = Req.DataOffs * 4
                 Dim Length As Integer = Req.DataSize * 4
+                If Not DS.ValidSubscription(Offs, Length) Then Exit Sub
                 Dim Sub_ As Subscription = DS.FindSubscription(RemoteEP, Offs, Length)
                 If Sub_ Is Nothing Then
                     DS.AddSubscription(New Subscription(RemoteEP, Offs, Length))

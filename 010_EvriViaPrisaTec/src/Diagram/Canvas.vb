@@ -46,8 +46,10 @@ Namespace Diagram
 		#Region "Methoden"
 
 		Public Sub Resize(S As Size)
-			' Creates a new bitmap scaled from the current content to the new size.
+			' Creates a new bitmap scaled from the current content to the new size; the old one goes.
+			Dim Old As Bitmap = mBitmap
 			mBitmap = New Bitmap (Me.Bitmap, S)
+			Old.Dispose()
 		End Sub
 
 		#End Region

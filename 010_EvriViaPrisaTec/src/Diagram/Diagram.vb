@@ -228,6 +228,7 @@ Namespace Diagram
             ' diagram Y is Height - 15, which is screen row 15.
             DrawString(mHeader, F, B, LeftSpace + (Width - Space.Horizontal - Size.Width) \ 2, Height - TopSpace \ 2 + Size.Height \ 2)
             F.Dispose()
+            B.Dispose()
         End Sub
 
         ''' <summary>
@@ -251,7 +252,7 @@ Namespace Diagram
         End Sub
 
         Friend Overridable Sub FillRectangle(ByVal B As Brush, ByVal Pos As PointF, ByVal S As SizeF)
-            G.FillRectangle(B, Pos.X, Transform(Pos.Y), S.Width, -S.Height)
+            G.FillRectangle(B, Pos.X, Transform(Pos.Y + S.Height), S.Width, S.Height)
         End Sub
 
         ''' <summary>
@@ -302,13 +303,17 @@ Namespace Diagram
             Region = G.Clip
             ' This rectangle is in screen coordinates (top-left origin), so it uses TopSpace, not
             ' BottomSpace. Graphs are clipped to the drawing area.
-            G.Clip = New Region(New Rectangle(LeftSpace, TopSpace, Width - LeftSpace - RightSpace, Height - BottomSpace - TopSpace))
+            Dim GraphClip As New Region(New Rectangle(LeftSpace, TopSpace, Width - LeftSpace - RightSpace, Height - BottomSpace - TopSpace))
+            G.Clip = GraphClip
             For I As Integer = 0 To mGraphList.Count - 1
                 mGraphList.Item(I).Draw()
             Next
             ' The previous clip is restored before the header is drawn, because the header lies in
             ' the top spacing outside the graph clip.
             G.Clip = Region
+            ' The clip setter keeps a copy, so both regions can go.
+            GraphClip.Dispose()
+            Region.Dispose()
 
             DrawHeader()
 

@@ -29,6 +29,8 @@ Namespace Diagram
                 ' Adds the graph only if it is not already listed, so setting the same owner twice
                 ' creates no duplicate.
                 If Not value Is Nothing Then
+                    ' A graph moved to another diagram leaves the old one first.
+                    If Not mOwner Is Nothing AndAlso Not mOwner Is value Then Owner = Nothing
                     mOwner = value
                     If Not value.GraphList.Contains(Me) Then
                         value.GraphList.Add(Me)
@@ -181,6 +183,7 @@ Namespace Diagram
                         Throw New ArgumentOutOfRangeException("Val")
                     Else
                         mDotSize = Value
+                        ForceRedraw()
                     End If
                 End If
             End Set

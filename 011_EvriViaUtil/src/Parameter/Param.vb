@@ -295,8 +295,8 @@ Namespace Parameter
         ' Parameter aktivieren
         Public Sub Activate()
 
-            ' Aufruf an Owner weiterleiten
-            Owner.Activate(Me)
+            ' Aufruf an Owner weiterleiten; a parameter without an owner has nobody to tell.
+            If Owner IsNot Nothing Then Owner.Activate(Me)
 
         End Sub
 

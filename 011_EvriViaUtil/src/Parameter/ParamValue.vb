@@ -35,9 +35,10 @@ Namespace Parameter
             If (MyType Is GetType(String)) Then
 
                 ' Wenn ein String-Parameter in Hochkommata eingeschlossen ist, diese entfernen
-                If V.StartsWith("""") AndAlso V.EndsWith("""") Then
+                If V.Length >= 2 AndAlso V.StartsWith("""") AndAlso V.EndsWith("""") Then
                     ' Quotes are removed only when the text both starts and ends with one. A
-                    ' quoted abc gives abc; abc with only a trailing quote stays as it is.
+                    ' quoted abc gives abc; abc with only a trailing quote, or a lone quote, stays
+                    ' as it is.
                     Return New StringValue(V.Substring(1, V.Length - 2))
                 End If
 

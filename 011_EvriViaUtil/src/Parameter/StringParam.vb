@@ -179,8 +179,8 @@ Namespace Parameter
 
         Public Overrides ReadOnly Property ValueType() As System.Type
             Get
-                ' GetType needs a stored value that is not Nothing.
-                Return mValue.GetType()
+                ' The stored value may be Nothing, so the type is named, not taken from it.
+                Return GetType(String)
             End Get
         End Property
 

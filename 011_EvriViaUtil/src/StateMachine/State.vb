@@ -49,15 +49,15 @@ Namespace StateMachine
             End Get
 
             Set(ByVal Val As State)
-                ' Setting the parent recomputes this state's level: a root is 1, its child 2, a
-                ' grandchild 3.
+                ' Setting the parent recomputes the level of this state and, through Level, of its
+                ' descendants: a root is 1, its child 2, a grandchild 3.
                 If (Me Is Val) Then Throw New ArgumentException("Der Eltern-Zustand kann nicht der gleiche wie dieser Zustand sein")
 
                 mParentState = Val
                 If (mParentState Is Nothing) Then
-                    mLevel = 1
+                    Level = 1
                 Else
-                    mLevel = mParentState.Level + 1
+                    Level = mParentState.Level + 1
                 End If
             End Set
         End Property

@@ -659,11 +659,11 @@ Public Class Communicator
     mLineCount = M.LineCount
     ' mLines stays Nothing when no line count is given, so RequestDoneData then carries Nothing.
     If mLineCount > 0 Then mLines = New StringCollection()
+    mUserData = M.RequestData
     If mCommConnection.State <> Client.States.Connected Then
       RequestDone("Keine Comm-Verbindung!")
       Return
     End If
-    mUserData = M.RequestData
     CommSend(M.Request)
   End Sub
 

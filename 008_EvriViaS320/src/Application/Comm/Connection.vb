@@ -42,7 +42,8 @@ Namespace Application.Comm
   Public Overloads Sub Send(ByVal S As String)
     If Not S.EndsWith(vbLf) Then S &= vbLf
     ' The string itself is the user token, so OnSendComplete can report which command went out.
-    Send(System.Text.Encoding.Default.GetBytes(S), 0, S.Length, S)
+    Dim Bytes As Byte() = System.Text.Encoding.Default.GetBytes(S)
+    Send(Bytes, 0, Bytes.Length, S)
   End Sub
   Private mIncoming As String = "" ' Warning: Threadsafety!
   ''' <summary>

@@ -78,16 +78,17 @@ Namespace Controller.Link
             If mCurrentRequest Is Nothing Then
               RaiseCommError("OnReceiveComplete", "M.IsReply aber mCurrentRequest ist leer")
             Else
-              HandleAnswer(mCurrentRequest, M)
+              ' A reply that cannot be handled still ends its request, with InvalidData.
+              If Not HandleAnswer(mCurrentRequest, M) Then mCurrentRequest.DoCallback(Me, MsgError.InvalidData, Nothing)
               ' The slot is cleared even when HandleAnswer returns False, so the next reply is not
               ' paired with a stale request.
               mCurrentRequest = Nothing
             End If
           ElseIf M.IsUnsolicited Then
-            ' Unaufgeforderte Nachricht
+            ' Unaufgeforderte Nachricht. A faulty one is framed all the same, so the bytes after it
+            ' are read on.
             If Not HandleUnsolicitedMsg(M) Then
               RaiseCommError("OnReceiveComplete", "Fehlerhafte Nachricht empfangen")
-              Exit Sub
             End If
           End If
           ' The builder must be reset after every finished message, or the next byte would be
