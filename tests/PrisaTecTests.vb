@@ -92,6 +92,7 @@ Public Class PrisaTecTests
       CS.XAxis.SetMarker("limit", 7.0)
       D.Draw()
       Assert.Equal(Color.Blue.ToArgb, Pixel(D, CS, 7, 5.5))
+      Assert.Equal(New System.Windows.Point(0.25, 7.5), CS.FromSI(New System.Windows.Point(0.25, 7.5)))
     End Using
   End Sub
 

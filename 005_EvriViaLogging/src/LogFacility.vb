@@ -3,8 +3,10 @@ Public Class LogFacility
     Private mName As String                 ' Unveränderliche Name des Facility
     Private mDebugEnabled As Boolean        ' Debug-Level eingeschaltet bzw. aus?
 
-    '   Immer die gleiche Factility für "nicht angegeben"
-    Private Shared mDefault As New LogFacility("", True)
+    '   Immer die gleiche Factility für "nicht angegeben". It is made on first use through
+    '   Log.CreateFacility, not by a type initializer: that would register it under Log's lock
+    '   while a thread holding the lock waits for the initializer to create a facility.
+    Private Shared mDefault As LogFacility
 
     Public ReadOnly Property Name() As String
         Get
@@ -26,6 +28,7 @@ Public Class LogFacility
 
     Public Shared ReadOnly Property [Default]() As LogFacility
         Get
+            If mDefault Is Nothing Then mDefault = Log.CreateFacility("")
             Return mDefault
         End Get
     End Property

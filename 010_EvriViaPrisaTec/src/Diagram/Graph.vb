@@ -29,8 +29,11 @@ Namespace Diagram
                 ' Adds the graph only if it is not already listed, so setting the same owner twice
                 ' creates no duplicate.
                 If Not value Is Nothing Then
-                    ' A graph moved to another diagram leaves the old one first.
-                    If Not mOwner Is Nothing AndAlso Not mOwner Is value Then Owner = Nothing
+                    ' A graph moved to another diagram leaves the old one first, which redraws.
+                    If Not mOwner Is Nothing AndAlso Not mOwner Is value Then
+                        mOwner.GraphList.Remove(Me)
+                        ForceRedraw()
+                    End If
                     mOwner = value
                     If Not value.GraphList.Contains(Me) Then
                         value.GraphList.Add(Me)
