@@ -132,7 +132,7 @@ Public Class Discoverer
 				ThreadPool.QueueUserWorkItem(AddressOf DiscoverThread, New ThreadControl(Me, NetIF, mId))
 				mWorkers += 1
 			Next
-			If mWorkers = 0 Then mDiscovering = False
+			If Interfaces.Count = 0 Then mDiscovering = False
 		End SyncLock
 		If Interfaces.Count = 0 Then RaiseEvent DiscoveryDone(Me)
 	End Sub

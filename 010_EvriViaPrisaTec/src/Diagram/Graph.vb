@@ -26,27 +26,22 @@ Namespace Diagram
                 Return mOwner
             End Get
             Set(ByVal value As Diagram)
+                ' Leaving its diagram, for another one or for none, the graph is removed and the
+                ' redraw is requested while mOwner still refers to the old diagram, so that
+                ' diagram is flagged. Once mOwner is Nothing, ForceRedraw does nothing.
+                If Not mOwner Is Nothing AndAlso Not mOwner Is value AndAlso mOwner.GraphList.Contains(Me) Then
+                    mOwner.GraphList.Remove(Me)
+                    ForceRedraw()
+                End If
                 ' Adds the graph only if it is not already listed, so setting the same owner twice
                 ' creates no duplicate.
                 If Not value Is Nothing Then
-                    ' A graph moved to another diagram leaves the old one first, which redraws.
-                    If Not mOwner Is Nothing AndAlso Not mOwner Is value Then
-                        mOwner.GraphList.Remove(Me)
-                        ForceRedraw()
-                    End If
                     mOwner = value
                     If Not value.GraphList.Contains(Me) Then
                         value.GraphList.Add(Me)
                         ForceRedraw()
                     End If
                 Else
-                    ' The graph is removed and the redraw is requested while mOwner still refers
-                    ' to the old diagram, so that diagram is flagged. Once mOwner is Nothing,
-                    ' ForceRedraw does nothing.
-                    If Not mOwner Is Nothing AndAlso mOwner.GraphList.Contains(Me) Then
-                        mOwner.GraphList.Remove(Me)
-                        ForceRedraw()
-                    End If
                     mOwner = value
                     ForceRedraw()
                 End If
