@@ -235,7 +235,7 @@ Public Class MessageBox
         SetAcceptButton(0)
       Case &H100
         SetAcceptButton(1)
-      Case &H200
+      Case MsgBoxStyle.DefaultButton3
         SetAcceptButton(2)
     End Select
 
