@@ -54,7 +54,7 @@ Public NotInheritable Class Log
         Set(ByVal val As Integer)
             ' Only 0..7 (Emergency..Debug) is accepted. Setting Warning (4) keeps levels 0..4
             ' and drops Notice, Info and Debug.
-            If (val < 0) Or (val > Log.Debug) Then
+            If (val < Log.Emergency) Or (val > Log.Debug) Then
                 Throw New ArgumentOutOfRangeException("Val", "Gültiger Bereich ist 0..7")
             End If
 
