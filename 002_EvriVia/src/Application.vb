@@ -974,23 +974,22 @@ Public NotInheritable Class Application
     ''' <param name="IncIOComplete">Zahl der I/O Threads</param>
     ''' <remarks>Senkt die Latenzen bei vielen gleichzeitig gestarteten Ereignissen</remarks>
     Public Shared Sub IncreaseMinThreadPoolThreads(ByVal IncWorkers As Integer, Optional ByVal IncIOComplete As Integer = 0)
-        ' D and C receive the maximum worker and I/O counts, B and A the minimum ones.
-        Dim A, B, C, D As Integer
+        Dim MinIOComplete, MinWorkers, MaxIOComplete, MaxWorkers As Integer
 
-        ThreadPool.GetMaxThreads(D, C)
-        ThreadPool.GetMinThreads(B, A)
+        ThreadPool.GetMaxThreads(MaxWorkers, MaxIOComplete)
+        ThreadPool.GetMinThreads(MinWorkers, MinIOComplete)
 
-        B += IncWorkers
-        A += IncIOComplete
+        MinWorkers += IncWorkers
+        MinIOComplete += IncIOComplete
 
-        If B > D Then D = B
-        If A > C Then C = A
+        If MinWorkers > MaxWorkers Then MaxWorkers = MinWorkers
+        If MinIOComplete > MaxIOComplete Then MaxIOComplete = MinIOComplete
 
         ' Max is raised before Min because SetMinThreads is refused when a minimum exceeds the
         ' current maximum. For example, min 4/4 and max 1023/1000 with IncWorkers 16 gives min
         ' 20/4 and leaves max unchanged. The Boolean results of both calls are ignored.
-        ThreadPool.SetMaxThreads(D, C)
-        ThreadPool.SetMinThreads(B, A)
+        ThreadPool.SetMaxThreads(MaxWorkers, MaxIOComplete)
+        ThreadPool.SetMinThreads(MinWorkers, MinIOComplete)
     End Sub
 
     ''' <summary>Suche einer Kommandozeilenoption</summary>
