@@ -537,7 +537,7 @@ Public NotInheritable Class Application
             Debug.Assert(Device.WasDiscovered, "")
 
             'Wert des Geräts
-            Dim S320 As UInteger = MakeIP(Device.IPAddress)
+            Dim DeviceAddr As UInteger = MakeIP(Device.IPAddress)
 
             'IP-Mask des Geräts
             Dim Netmask As UInteger = MakeIP(Device.Netmask)
@@ -566,8 +566,8 @@ Public NotInheritable Class Application
                     Dim Reach As Reachability = Reachability.None
 
                     'Erreichbarkeit
-                    If (S320 And Mask) = (Addr And Mask) Then Reach = Reach Or Reachability.Outgoing
-                    If (S320 And Netmask) = (Addr And Netmask) Then Reach = Reach Or Reachability.Incoming
+                    If (DeviceAddr And Mask) = (Addr And Mask) Then Reach = Reach Or Reachability.Outgoing
+                    If (DeviceAddr And Netmask) = (Addr And Netmask) Then Reach = Reach Or Reachability.Incoming
 
                     'Verfügbarkeit
                     If Reach <> Reachability.None Then Return Reach
