@@ -1552,18 +1552,18 @@ Public NotInheritable Class Application
             Dim LogSection As [IniFile].Section = mIniFile.FindSection("Logging")
             Dim SysLogEntry As Entry = LogSection.TryFindEntry("SysLogServer")
             If SysLogEntry IsNot Nothing Then
-                ' 17 stays in use when reading SysLogFacility raises an IniFile.Exception or
+                ' Local1 stays in use when reading SysLogFacility raises an IniFile.Exception or
                 ' the value is out of range.
-                Dim Facility As Integer = 17
+                Dim Facility As Integer = Syslog.Facility.Local1
                 Try
                     Dim FacilityEntry As Entry = LogSection.FindEntry("SysLogFacility")
                     Facility = FacilityEntry.AsInteger
 
                     If Not Syslog.Facility.InRange(Facility) Then
-                        Facility = 17
+                        Facility = Syslog.Facility.Local1
                     End If
                 Catch Cfg As IniFile.Exception
-                    Facility = 17
+                    Facility = Syslog.Facility.Local1
                 End Try
 
                 Try
