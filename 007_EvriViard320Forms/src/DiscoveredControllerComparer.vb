@@ -52,7 +52,7 @@ Public Class DiscoveredControllerComparer
         Dim i As Integer
 
         Select Case Column
-            Case 1
+            Case DiscoverDialog.DiscoveredController.Columns.Address
                 bytesA = itemA.IPAddress.GetAddressBytes()
                 bytesB = itemB.IPAddress.GetAddressBytes()
                 ' bytesB is indexed with bytesA's bounds, so both addresses need the same byte
