@@ -295,7 +295,7 @@ Namespace Diagram
         ''' </summary>
         Protected Overridable Sub DrawLine(ByVal XAxis As Axis, ByVal YAxis As Axis)
             Dim First As Boolean = True
-            Dim FirstPoint As Windows.Point
+            Dim PreviousPoint As Windows.Point
             Dim Pen As New Pen(mColor, mLineWidth)
             Pen.SetLineCap(LineCap.Round, LineCap.Round, DashCap.Round)
             For Each lPoint As Windows.Point In mCoordinates
@@ -305,13 +305,13 @@ Namespace Diagram
                 ' range-checked here; the diagram clip cuts off what lies outside.
                 If Not First Then
                     First = False
-                    Dim AP1 As PointF = mCoordinateSystem.AbsPos(FirstPoint)
+                    Dim AP1 As PointF = mCoordinateSystem.AbsPos(PreviousPoint)
                     Dim AP2 As PointF = mCoordinateSystem.AbsPos(lPoint)
                     mOwner.DrawLine(Pen, AP1, AP2)
                 Else
                     First = False
                 End If
-                FirstPoint = lPoint
+                PreviousPoint = lPoint
             Next
             Pen.Dispose()
         End Sub
