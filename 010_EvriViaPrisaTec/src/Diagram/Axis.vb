@@ -543,24 +543,22 @@ Namespace Diagram
       With Diagram
         Dim LabelSize As SizeF = .MeasureString(mLabel, LabelFont)
         Dim UnitSize As SizeF
-        Dim UnitText As String
         Dim x1, x2, xG As Single
-        Dim yG As Single
+        Dim WidthDiff As Single
         ' Label and unit start 5 units right of the drawing area's right edge.
         xG = DrawingArea.Right + 5
         If ShowUnit Then
-          UnitText = UnitName
           UnitSize = .MeasureString(UnitName, LabelFont)
           x1 = xG
           x2 = xG
-          ' yG holds the width difference here. The narrower text is indented by half of it so the
+          ' The narrower text is indented by half of WidthDiff so the
           ' two are centred on each other. Example: a label 40 wide and a unit 20 wide give 20, so
           ' the unit starts 10 further right.
-          yG = LabelSize.Width - UnitSize.Width
-          If yG > 0 Then
-            x2 += yG / 2
+          WidthDiff = LabelSize.Width - UnitSize.Width
+          If WidthDiff > 0 Then
+            x2 += WidthDiff / 2
           Else
-            x1 -= yG / 2
+            x1 -= WidthDiff / 2
           End If
           ' The label is offset by one label height from the unit, which sits at the axis line.
           .DrawString(mLabel, LabelFont, Brush, x1, DrawingArea.Bottom + LabelSize.Height)
@@ -695,7 +693,6 @@ Namespace Diagram
         x = DrawingArea.Left - LabelSize.Width / 2
         y = DrawingArea.Top + 5 + LabelSize.Height
         If ShowUnit Then
-          Dim UnitText As String = UnitName
           Dim UnitSize As SizeF = .MeasureString(UnitName, LabelFont)
           Dim x2, y2 As Single
           ' The label moves one unit height further than the unit so the two lines do not overlap.
