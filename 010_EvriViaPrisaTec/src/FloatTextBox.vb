@@ -250,7 +250,6 @@ Public Class FloatTextBox
   ''' Create a regex to check for numbers
   ''' </summary>
   Private Sub BuildRegex()
-    Dim str As String
     Dim sb As New System.Text.StringBuilder()
     ' Example with 2 digits and "." as separator: ^[+-]?\d{0,15}\.?\d{0,2}$. Every part is
     ' optional, so partial input such as "", "-" or "12." passes while typing. At most 15
@@ -266,7 +265,6 @@ Public Class FloatTextBox
       sb.Append("}")
     End If
     sb.Append("$")
-    str = sb.ToString()
     mRegex = New Regex(sb.ToString(), RegexOptions.CultureInvariant Or _
       RegexOptions.Compiled Or RegexOptions.CultureInvariant)
   End Sub

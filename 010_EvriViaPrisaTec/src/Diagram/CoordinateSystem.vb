@@ -192,13 +192,11 @@ Namespace Diagram
 
 		Public Function ToSI(C As System.Windows.Point) As System.Windows.Point
 			' Each coordinate is converted with its own axis's unit.
-			Dim P = New System.Windows.Point (mXAxis.ToSI(C.X), mYAxis.ToSI(C.Y))
-			Return P
+			Return New System.Windows.Point (mXAxis.ToSI(C.X), mYAxis.ToSI(C.Y))
 		End Function
 
 		Public Function FromSI(C As System.Windows.Point) As System.Windows.Point
-			Dim P = new System.Windows.Point (mXAxis.FromSI(C.X), mYAxis.FromSI(C.Y))
-			Return P
+			Return new System.Windows.Point (mXAxis.FromSI(C.X), mYAxis.FromSI(C.Y))
 		End Function
 
 		Public Function IsInRange(Data As System.Windows.Point) As Boolean
@@ -224,8 +222,7 @@ Namespace Diagram
 		End Function
 
 		Public Function AbsPos(Data As System.Windows.Point) As PointF
-			Dim P = New PointF (mXAxis.AbsPos(Data.X), mYAxis.AbsPos(Data.Y))
-			Return P
+			Return New PointF (mXAxis.AbsPos(Data.X), mYAxis.AbsPos(Data.Y))
 		End Function
 
 		Public Sub Draw()

@@ -124,11 +124,10 @@ Namespace Diagram
                 ' Y is the bottom spacing because diagram coordinates run upward from the bottom
                 ' edge. With a 400x300 control and the default padding 50;50;50;40 (left, top,
                 ' right, bottom), the area is X 50, Y 40, width 300, height 210.
-                Dim Result As AreaF = New AreaF(CSng(mSpace.Left), _
-                                                CSng(mSpace.Bottom), _
-                                                CSng(Me.Width - mSpace.Left - mSpace.Right), _
-                                                CSng(Me.Height - mSpace.Bottom - mSpace.Top))
-                Return Result
+                Return New AreaF(CSng(mSpace.Left), _
+                                 CSng(mSpace.Bottom), _
+                                 CSng(Me.Width - mSpace.Left - mSpace.Right), _
+                                 CSng(Me.Height - mSpace.Bottom - mSpace.Top))
             End Get
         End Property
 
@@ -199,13 +198,11 @@ Namespace Diagram
         End Function
 
         Protected Function Transform(ByVal X As Single, ByVal Y As Single) As PointF
-            Dim Result As PointF = New PointF(X, Height - Y)
-            Return Result
+            Return New PointF(X, Height - Y)
         End Function
 
         Protected Function Transform(ByVal P As PointF) As PointF
-            Dim Result As PointF = New PointF(P.X, Height - P.Y)
-            Return Result
+            Return New PointF(P.X, Height - P.Y)
         End Function
 
         Friend Shared Function Translate(ByVal P As PointF, ByVal X As Single, ByVal Y As Single) As PointF
