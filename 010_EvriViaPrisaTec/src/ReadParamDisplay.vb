@@ -337,7 +337,7 @@ Public Class ReadParamDisplay
         End If
         ' Any nonzero ErrCode counts as an error and switches the colors before the text is
         ' built.
-        ErrorMode = (P.ErrCode <> 0)
+        ErrorMode = (P.ErrCode <> ReadParamError.EOK)
         Dim Res As String
         If ErrorMode Then
             ' In error mode only the code is shown, with no unit and no decimals.
