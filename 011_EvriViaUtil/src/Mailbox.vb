@@ -144,7 +144,7 @@ Public Class Mailbox(Of T)
     If No = WaitHandle.WaitTimeout Then
       Return False
     End If
-    Dim Mb As Mailbox(Of T) = CType(Mailboxes(No), Mailbox(Of T))
+    Dim Mb As Mailbox(Of T) = Mailboxes(No)
 
     SyncLock Mb.mLock
       O = Mb.mQueue(Mb.mTail)
