@@ -124,9 +124,7 @@ Namespace StateMachine
             ' This dispatches at once, bypassing the queue and the initialization check;
             ' InitStateMachine must have run first.
             Dim E As StateMachineEvent = New StateMachineEvent(EventId, Args)
-            Dim R As TransResult = Dispatch(E)
-
-            Return R
+            Return Dispatch(E)
         End Function
 
         ''' <summary>
@@ -159,7 +157,6 @@ Namespace StateMachine
         End Sub
 
         Private Function Dispatch(ByVal E As StateMachineEvent) As TransResult
-            Dim HandlingState As State
             Dim R As TransResult
             Dim EvResult As TransDoneEventArgs
 
