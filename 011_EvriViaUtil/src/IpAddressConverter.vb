@@ -39,8 +39,7 @@ Public Class IPAddressConverter
 
   Public Overrides Function ConvertTo(ByVal Context As System.ComponentModel.ITypeDescriptorContext, ByVal Culture As System.Globalization.CultureInfo, ByVal Value As Object, ByVal DestinationType As System.Type) As Object
     If DestinationType Is GetType(String) Then
-      Dim IP As IPAddress = CType(Value, IPAddress)
-      Return IP.ToString
+      Return CType(Value, IPAddress).ToString
     ElseIf DestinationType Is GetType(InstanceDescriptor) Then
       If Value Is Nothing Then Return Nothing
       Dim IP As IPAddress = CType(Value, IPAddress)
