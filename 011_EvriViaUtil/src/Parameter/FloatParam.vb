@@ -210,10 +210,10 @@ Namespace Parameter
             ' Prüfen, ob Wert im Wertebereich liegt
             If mRange.Contains(CType(V, FloatValue)) = False Then
                 ' Für Textausgaben den Range in User-Einheiten umrechnen
-                Dim SIRange As New Range(Of Double)(FromSI(mRange.Start), FromSI(mRange.End))
+                Dim UserRange As New Range(Of Double)(FromSI(mRange.Start), FromSI(mRange.End))
                 Dim UnitStr As String = ""
                 If (mUnit Is Nothing = False) Then UnitStr = " " + mUnit.Name
-                Throw New ValidationFailedException("Wert liegt nicht im Bereich " + SIRange.ToString() + UnitStr)
+                Throw New ValidationFailedException("Wert liegt nicht im Bereich " + UserRange.ToString() + UnitStr)
             End If
 
         End Sub
