@@ -202,7 +202,7 @@ Public Class Client
             ' out.
             SB.Length = 0
 
-            ' \langle{}FACILITY * 8\rangle{} + \langle{}SEVERITY\rangle{}
+            ' <FACILITY * 8> + <SEVERITY>
             SB.Append("<"c)
             ' Each target uses its own facility, so one message can carry different priorities.
             ' Facility User (1) with severity value 4 gives (1 << 3) Or 4 = 12, so the message
