@@ -189,11 +189,6 @@ Public Class Client
     Public Sub Send(ByVal DT As DateTime, ByVal Severity As Severity, ByVal Msg As String)
         ' With no servers added, nothing is built or sent and no error is reported.
         Dim SB As New StringBuilder
-        Dim Data As String
-
-
-        ' Teile der Meldung zusammensammeln
-        Data = Timestamp.ToString(DT).ToString() & " " & Msg
 
         ' An alle Empfänger senden
         For Each T As Target In mServerList
@@ -211,7 +206,7 @@ Public Class Client
             SB.Append(">"c)
 
             ' Zeitstempel
-            SB.Append(Timestamp.ToString(DT).ToString())
+            SB.Append(Timestamp.ToString(DT))
             SB.Append(" "c)
 
             ' Hostname
@@ -232,8 +227,6 @@ Public Class Client
 
             ' Nachricht verschicken
             Try
-                Dim s As String = SB.ToString()
-
                 ' ASCII encoding turns every non-ASCII character into "?". Only SocketException is
                 ' caught: it is reported and the loop continues with the remaining targets.
                 mSocket.SendTo(Encoding.ASCII.GetBytes(SB.ToString()), T.Server)
