@@ -103,7 +103,7 @@ Public Class S320CString : Inherits S320Data
   End Property
 
   Public Overrides Sub Read(ByVal Data As RawData)
-    mVal = Data.GetStr(CType(Data, IO.MemoryStream).Position, mSize)
+    mVal = Data.GetStr(Data.Position, mSize)
   End Sub
 
   Public Overrides Sub Write(ByVal Data As RawData)

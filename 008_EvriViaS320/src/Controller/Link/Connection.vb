@@ -174,7 +174,7 @@ Namespace Controller.Link
     Private Overloads Sub Send(ByVal R As Request)
       ' GetBuffer returns the whole backing buffer, which may be longer than the message, so only
       ' Length bytes are sent.
-      With DirectCast(R.Msg, MemoryStream)
+      With R.Msg
         Send(.GetBuffer, 0, .Length, R)
       End With
     End Sub
