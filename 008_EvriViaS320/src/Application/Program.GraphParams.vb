@@ -84,7 +84,7 @@ Partial Public Class Program
 
     Protected Overridable Sub SubscribeGraphParams()
         ' GraphMsgReceived maps reply values to params by their position in this same list.
-        Me.Device.LinkConnection.SendString(11000, Me.GraphParamString, AddressOf Me.GraphMsgError)
+        Me.Device.LinkConnection.SendString(Link.SendStringFacility.Graph, Me.GraphParamString, AddressOf Me.GraphMsgError)
     End Sub
 
     ' Wird ausgeltöst, wenn sich der Status der Verbindung zum Device ändert.

@@ -157,16 +157,16 @@ Namespace Controller.Link
       Dim T As Integer = Data.Facility
       ' Facilities 0 to 9999 are system messages and 10000 and up are user messages. A negative
       ' facility raises neither event.
-      If (T >= 0) AndAlso (T < 10000) Then ' Systemmeldung
+      If (T >= 0) AndAlso (T < SendStringFacility.User) Then ' Systemmeldung
         RaiseEvent SystemMsg(Me, Data)
 
-      ElseIf T >= 10000 Then
+      ElseIf T >= SendStringFacility.User Then
         ' Benutzermeldung
         RaiseEvent UserMsg(Me, Data)
 
       End If
       ' Grafiktreiber
-      If T = 11000 Then RaiseEvent GraphMsg(Me, Data.Message)
+      If T = SendStringFacility.Graph Then RaiseEvent GraphMsg(Me, Data.Message)
 
       Return True
     End Function
