@@ -107,7 +107,6 @@ Namespace Application.NetIO
 
   Private mIncoming As String = ""
   Protected Overrides Sub OnReceiveComplete(ByVal Data() As Byte, ByVal Count As Integer)
-    Dim I As Integer
     Dim StrF As NumberStyles
     Dim V As UInteger
     SyncLock (mLock)

@@ -188,7 +188,6 @@ Namespace Controller.Link
     Public Sub SendString(ByVal Facility As Integer, ByVal Message As String, Optional ByVal Callback As ReplyCallback = Nothing)
       ' Message must not be Nothing. It may hold at most 255 characters.
       If Message.Length > 255 Then Throw New ArgumentOutOfRangeException("Message", "Length must not exceed 255 chars")
-      Dim F As New S320Integer(Facility)
       Dim M As New Msg(MsgCode.SendString)
       M.WriteU32(Facility)
       M.WriteString(Message)
