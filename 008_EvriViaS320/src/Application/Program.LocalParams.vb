@@ -167,11 +167,11 @@ Partial Public Class Program
 					' A digit count outside 0 to 6 falls back to 0.
 					If PD < 0 Or PD > 6 Then PD = 0
 					Dim n As String = AttributeList("name")
-					Dim D1 As Integer = AttributeList.AsInteger("ds")
-                    Dim d2 As Integer = AttributeList.AsInteger("do")
+					Dim DataSet As Integer = AttributeList.AsInteger("ds")
+                    Dim DataOffs As Integer = AttributeList.AsInteger("do")
                     ' A negative ds means the parameter belongs to no data set.
-                    If D1 >= 0 Then
-                        Me.AddReadParam(New ReadParam(Me, Number, U, PD, n, D1, d2))
+                    If DataSet >= 0 Then
+                        Me.AddReadParam(New ReadParam(Me, Number, U, PD, n, DataSet, DataOffs))
                     Else
                         Me.AddReadParam(New ReadParam(Me, Number, U, PD, n))
                     End If

@@ -65,14 +65,14 @@ Public Class Communicator
     ''' hexadezimaler Wert interpretiert.
     ''' </summary>
     Public Function AsInteger(ByVal Attr As String) As Integer
-      Dim AS1 As String = Me.Item(Attr)
+      Dim Value As String = Me.Item(Attr)
       ' The hex form is read as two's complement, so "$FF" gives 255 and "$FFFFFFFF" gives -1. The
       ' decimal form allows a leading sign but no whitespace.
-      If AS1.StartsWith("$") Then
-        Return Integer.Parse(AS1.Substring(1), _
+      If Value.StartsWith("$") Then
+        Return Integer.Parse(Value.Substring(1), _
             NumberStyles.AllowHexSpecifier, CultureInfo.InvariantCulture)
       Else
-        Return Integer.Parse(AS1, NumberStyles.AllowLeadingSign, CultureInfo.InvariantCulture)
+        Return Integer.Parse(Value, NumberStyles.AllowLeadingSign, CultureInfo.InvariantCulture)
       End If
     End Function
 
@@ -81,13 +81,13 @@ Public Class Communicator
     ''' hexadezimaler Wert interpretiert.
     ''' </summary>
     Public Function AsUInteger(ByVal Attr As String) As UInteger
-      Dim AS1 As String = Me.Item(Attr)
-      If AS1.StartsWith("$") Then
-        Return UInteger.Parse(AS1.Substring(1), _
+      Dim Value As String = Me.Item(Attr)
+      If Value.StartsWith("$") Then
+        Return UInteger.Parse(Value.Substring(1), _
             NumberStyles.AllowHexSpecifier, CultureInfo.InvariantCulture)
       Else
         ' NumberStyles.None accepts only digits, so a sign or whitespace makes the parse fail.
-        Return UInteger.Parse(AS1, NumberStyles.None, CultureInfo.InvariantCulture)
+        Return UInteger.Parse(Value, NumberStyles.None, CultureInfo.InvariantCulture)
       End If
     End Function
 
