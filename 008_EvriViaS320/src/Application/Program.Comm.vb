@@ -162,7 +162,7 @@ Partial Public Class Program
 	Public Delegate Sub InitParamsCompleteDelegate(ByVal Source As Program, ByVal ErrorMsg As String)
 	Public Delegate Sub ReadParamsCompleteDelegate(ByVal Source As Program, ByVal ErrorMsg As String)
 	Public Delegate Sub DumpParamsCompleteDelegate(ByVal Source As Program, ByVal ErrorMsg As String)
-	Public Delegate Sub WriteModifedCompleteDelegate(ByVal Source As Program, ByVal ErrorMsg As String)
+	Public Delegate Sub WriteModifiedCompleteDelegate(ByVal Source As Program, ByVal ErrorMsg As String)
 
 	Public Delegate Sub RequestDataReceivedDelegate(ByVal Source As Program, ByVal RequestData As Application.Comm.Communicator.RequestData)
 	Public Delegate Sub RequestDoneDelegate(ByVal Source As Program, ByVal Data As Program.RequestDoneData)
