@@ -63,7 +63,7 @@ Partial Public Class Program
 
     Protected Overridable Sub GraphMsgError(ByVal Source As Link.Connection, ByVal ErrorCode As Integer, ByVal Data As Link.MsgData)
         ' Error code 0 means no error, so nothing is invalidated.
-        If ErrorCode = 0 Then Exit Sub
+        If ErrorCode = Link.MsgError.OK Then Exit Sub
         Log.WriteError(Me, "GraphMsgError: " & Link.MsgError.ToString(ErrorCode))
         ' Without a list there is nothing to invalidate.
         If Me.mGraphParamList Is Nothing Then Exit Sub

@@ -65,7 +65,7 @@ Partial Public Class Program
 	' Key des Controllers in einer CollectionContoller
 	Private mKey As String = Nothing
 	' Verbindungszustand zum Controller
-	Private mLinkState As Network.ManagedTcp.Client.States = 0
+	Private mLinkState As Network.ManagedTcp.Client.States = Network.ManagedTcp.Client.States.Closed
 
 	' Liste aller Parameter
 	Private mDataSets() As DataSet = {New DataSet(Me), New DataSet(Me), New DataSet(Me), New DataSet(Me), New DataSet(Me), _

@@ -132,7 +132,7 @@ Namespace Controller.Link
 
           End Select
 
-          Request.DoCallback(Me, 0, Data)
+          Request.DoCallback(Me, MsgError.OK, Data)
         End If
         Return True
 
