@@ -19,8 +19,8 @@ Partial Public Class Program
     ''' that waits forever.
     ''' </summary>
     Protected Overridable Sub OnGraphDataChanged()
+        Me.AcquireReaderLock()
         Try
-            Me.AcquireReaderLock()
             Dim Param As ReadParam
             For Each Param In Me.mGraphParamList
                 Param.OnDataChanged()
@@ -69,8 +69,8 @@ Partial Public Class Program
         If Me.mGraphParamList Is Nothing Then Exit Sub
         ' Wenn die Angefordete R-Param-Liste ungültig ist, dann den Status aller R-Params ungültig setzen.
         Dim Time As DateTime = DateTime.UtcNow
+        Me.AcquireWriterLock()
         Try
-            Me.AcquireWriterLock()
             Dim Param As ReadParam
             For Each Param In Me.mGraphParamList
                 Param.Invalidate(Time, ReadParamError.EFAIL)
@@ -90,8 +90,8 @@ Partial Public Class Program
     ' Wird ausgeltöst, wenn sich der Status der Verbindung zum Device ändert.
     Protected Overridable Sub LinkStateChanged(ByVal Source As Device, ByVal OldState As Network.ManagedTcp.Client.States, ByVal NewState As Network.ManagedTcp.Client.States)
         Dim Invalidated As Boolean = False
+        Me.AcquireWriterLock()
         Try
-            Me.AcquireWriterLock()
 
             ' Verbindung zu falschem Device?
             If Not Source Is Me.mDevice Then
@@ -141,8 +141,8 @@ Partial Public Class Program
 
         Dim ParamsUpdated As Boolean = False
 
+        Me.AcquireWriterLock()
         Try
-            Me.AcquireWriterLock()
             If Not Me.mGraphParamList Is Nothing Then
 
                 ' Anzahl Werte empfangen
